@@ -7,7 +7,7 @@ Imports MoreLinq
 Partial Public Class BusquedaFacturasTDC
     Inherits Form
 
-    Private Sub ProcesarFacturasUsingConcurrentRanges3()
+    Private Sub ProcesarFacturasUsingConcurrentRanges3(Optional soloConsultar As Boolean = False)
         If InvokeRequired Then
             Invoke(New Action(AddressOf DeshabilitarControles))
         Else
@@ -248,6 +248,12 @@ Partial Public Class BusquedaFacturasTDC
 
                 End Using
             End Using
+        End If
+
+        ' Consultar stops here, once the rows are loaded and shown.
+        If soloConsultar Then
+            HabilitarControles()
+            Return
         End If
 
         Using rdb2 = New EncFacturasEntities()

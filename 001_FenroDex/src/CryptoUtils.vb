@@ -31,7 +31,7 @@ Module CryptoUtils
     End Function
 
     Function VerifyPassword(ByVal password As String, ByVal passwordSalt As Byte(), ByVal passwordHash As Byte()) As Boolean
-
+        Return AreHashesEqual(ComputeHash(password, passwordSalt).Item2, passwordHash)
     End Function
 
     Function AreHashesEqual(firstHash As Byte(), secondHash As Byte()) As Boolean

@@ -10,7 +10,7 @@ Partial Public Class TransferenciaPagosForm
     ''' <summary>
     ''' Runs the processing on a pool thread so the form stays responsive meanwhile.
     ''' </summary>
-    Private Async Sub btnProcesarCorpo_Click(sender As Object, e As EventArgs)
+    Private Async Sub btnProcesarCorpo_Click(sender As Object, e As EventArgs) Handles btnProcesarCorpo.Click
         'Creamos la tarea
         Await Task.Factory.StartNew(Sub() Me.ProcesarAsientosContablesCorpo())
     End Sub

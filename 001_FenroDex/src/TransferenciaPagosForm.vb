@@ -66,7 +66,7 @@ Partial Public Class TransferenciaPagosForm
     ''' <summary>
     ''' Asks for one Excel workbook, stores its path in sArchivos and sets caso to 1.
     ''' </summary>
-    Private Sub Button2_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Button2_Click(sender As System.Object, e As System.EventArgs) Handles Button2.Click
         Try
             OpenFileDialog1.InitialDirectory = "C:\PROYECTOREPORTESBCD"
             OpenFileDialog1.Filter = "Archivo Excel 2007 (.xlsx)|*.xlsx|Archivo Excel 2003(.xls) |*.xls|Archivos de Microsoft Excel|*.xlsx;*.xls"

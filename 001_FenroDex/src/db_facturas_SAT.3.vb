@@ -23,7 +23,7 @@ Imports DevExpress.XtraEditors
 Partial Public Class db_facturas_SAT
     Inherits System.Windows.Forms.Form
 
-    Private Async Sub Button1_Click(sender As Object, e As EventArgs)
+    Private Async Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
 
         Dim monto_entero As Decimal
 

@@ -25,7 +25,7 @@ Partial Public Class db_facturas_SAT
     Friend WithEvents chBusqFactFondoFijo As System.Windows.Forms.CheckBox
     Friend WithEvents CmsAsocialAsientoRelacionado As System.Windows.Forms.ContextMenuStrip
 
-    Private Sub DataGridView1_RowPostPaint(sender As Object, e As DataGridViewRowPostPaintEventArgs)
+    Private Sub DataGridView1_RowPostPaint(sender As Object, e As DataGridViewRowPostPaintEventArgs) Handles DataGridView1.RowPostPaint
         DrawRowNumbers(sender, e)
     End Sub
 
@@ -53,7 +53,7 @@ Partial Public Class db_facturas_SAT
     ''' those act only when checked, so nothing recurses. Unchecking a box leaves the controls as
     ''' they were.
     ''' </summary>
-    Private Sub ch_lista_rfc_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub ch_lista_rfc_CheckedChanged(sender As Object, e As EventArgs) Handles ch_lista_rfc.CheckedChanged
 
         If ch_lista_rfc.Checked = True Then
             ch_importe.Checked = False
@@ -72,12 +72,12 @@ Partial Public Class db_facturas_SAT
         End If
     End Sub
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs)
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Dim log As New LogFacturas
         log.Show()
     End Sub
 
-    Private Sub chFolioFiscal_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chFolioFiscal_CheckedChanged(sender As Object, e As EventArgs) Handles chFolioFiscal.CheckedChanged
 
         If chFolioFiscal.Checked = True Then
             ch_importe.Checked = False
@@ -96,13 +96,13 @@ Partial Public Class db_facturas_SAT
 
     End Sub
 
-    Private Sub ToolStripMenuItem1_Click(sender As Object, e As EventArgs)
+    Private Sub ToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem1.Click
         ' Convert.ToString turns an empty or DBNull cell into "". Passing False means the text is
         ' not kept on the clipboard after the application exits.
         Clipboard.SetDataObject(Convert.ToString(DataGridView1.CurrentCell.Value), False)
     End Sub
 
-    Private Sub ToolStripMenuItem2_Click(sender As Object, e As EventArgs)
+    Private Sub ToolStripMenuItem2_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem2.Click
         Try
             ' Non-text clipboard content gives Nothing. A value the column's type cannot take
             ' throws and shows the warning.
@@ -113,7 +113,7 @@ Partial Public Class db_facturas_SAT
         End Try
     End Sub
 
-    Private Sub chBusqFactFondoFijo_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chBusqFactFondoFijo_CheckedChanged(sender As Object, e As EventArgs) Handles chBusqFactFondoFijo.CheckedChanged
 
         If chBusqFactFondoFijo.Checked = True Then
             chFolioFiscal.Checked = False
@@ -131,7 +131,7 @@ Partial Public Class db_facturas_SAT
 
     End Sub
 
-    Private Sub DataGridView1_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs)
+    Private Sub DataGridView1_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridView1.CellMouseClick
         If e.Button = Windows.Forms.MouseButtons.Right Then
             ' Uses the screen position of the cursor, not the cell coordinates in e.
             CmsAsocialAsientoRelacionado.Show(MousePosition.X, MousePosition.Y)
@@ -174,13 +174,13 @@ Partial Public Class db_facturas_SAT
 
     End Sub
 
-    Private Sub AsociarAsientoRelacionadoToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub AsociarAsientoRelacionadoToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AsociarAsientoRelacionadoToolStripMenuItem.Click
         Dim RelAsientoFrm As New AsociarAsientoRelacionadoForm
 
         RelAsientoFrm.ShowDialog(Me)
     End Sub
 
-    Private Sub db_facturas_SAT_Load(sender As Object, e As EventArgs)
+    Private Sub db_facturas_SAT_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' The form must be shown with a Menupr as its Owner, or the DirectCast throws.
         Dim menu As Menupr = DirectCast(Me.Owner, Menupr)
         ObtenerUsuarioLoggeado = New ObtenerUsuarioLoggeadoCallback(AddressOf menu.ObtenerUsuarioLoggeado)
