@@ -28,6 +28,7 @@ CREATE TABLE TRANSFERENCIAPAGOS (
     periodo varchar(8) NULL,
     branch int NULL,
     cuenta_t varchar(50) NULL,
+    cuenta int NULL,
     ci varchar(10) NULL,
     concepto text NULL,
     importe money NULL,

@@ -29,6 +29,7 @@ Public Class TRANSFERENCIAPAGOS
     Public Property periodo As String
     Public Property branch As Nullable(Of Integer)
     Public Property cuenta_t As String
+    Public Property cuenta As Nullable(Of Integer)
     Public Property ci As String
     Public Property concepto As String
     Public Property importe As Nullable(Of Decimal)

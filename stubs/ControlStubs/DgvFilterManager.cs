@@ -1,5 +1,5 @@
 // Stands in for DgvFilterPopup.DgvFilterManager, which is not served: the plainest column filter on
-// a DataGridView. A right click on a column header lists that column's values; the one chosen
+// a dataGridView. A right click on a column header lists that column's values; the one chosen
 // filters the bound DataView (together with the other columns' choices), "(Todos)" clears it.
 using System;
 using System.Collections.Generic;
@@ -17,20 +17,20 @@ namespace DgvFilterPopup
 
         public DgvFilterManager(DataGridView dataGridView)
         {
-            DataGridView = dataGridView;
+            this.dataGridView = dataGridView;
             // a grid has one manager: a new one replaces the one made for the grid's earlier data
             if (current.TryGetValue(dataGridView, out var old)) { dataGridView.ColumnHeaderMouseClick -= old.HeaderClick; current.Remove(dataGridView); }
             current.Add(dataGridView, this);
             dataGridView.ColumnHeaderMouseClick += HeaderClick;
         }
 
-        public DataGridView DataGridView { get; }
+        readonly DataGridView dataGridView;
 
-        DataView View => ListBindingHelper.GetList(DataGridView.DataSource, DataGridView.DataMember) as DataView;
+        DataView View => ListBindingHelper.GetList(dataGridView.DataSource, dataGridView.DataMember) as DataView;
 
         void HeaderClick(object sender, DataGridViewCellMouseEventArgs e)
         {
-            var column = DataGridView.Columns[e.ColumnIndex];
+            var column = dataGridView.Columns[e.ColumnIndex];
             var view = View;
             if (e.Button != MouseButtons.Right || view == null || !view.Table.Columns.Contains(column.DataPropertyName)) return;
             string field = column.DataPropertyName;
@@ -41,8 +41,8 @@ namespace DgvFilterPopup
                 var item = (ToolStripMenuItem)menu.Items.Add(value == DBNull.Value ? "(Vacías)" : Convert.ToString(value), null, (s, a) => SetFilter(field, value));
                 item.Checked = filters.TryGetValue(field, out var f) && f == Condition(field, value);
             }
-            var cell = DataGridView.GetCellDisplayRectangle(e.ColumnIndex, -1, false);
-            menu.Show(DataGridView, cell.Left + e.X, cell.Top + e.Y);
+            var cell = dataGridView.GetCellDisplayRectangle(e.ColumnIndex, -1, false);
+            menu.Show(dataGridView, cell.Left + e.X, cell.Top + e.Y);
         }
 
         // CONVERT turns the column into text as the table's Locale writes it, so the value is written alike

@@ -8,13 +8,13 @@ using ClosedXML.Excel;
 
 namespace Microsoft.Office.Interop.Excel
 {
-    public enum XlBorderWeight { xlHairline = 1, xlMedium = -4138, xlThick = 4, xlThin = 2 }
-    public enum XlColorIndex { xlColorIndexAutomatic = -4105, xlColorIndexNone = -4142 }
-    public enum XlSaveAsAccessMode { xlExclusive = 3, xlNoChange = 1, xlShared = 2 }
+    public enum XlBorderWeight { xlThin = 2 }
+    public enum XlColorIndex { xlColorIndexAutomatic = -4105 }
+    public enum XlSaveAsAccessMode { xlNoChange = 1 }
 
     public class Application
     {
-        public Application() { Workbooks = new Workbooks(this); }
+        public Application() { Workbooks = new Workbooks(); }
         public bool Visible { get; set; }
         public Workbooks Workbooks { get; }
         public void Quit() => Workbooks.Close();
@@ -23,9 +23,8 @@ namespace Microsoft.Office.Interop.Excel
     public class Workbooks
     {
         readonly List<Workbook> open = new List<Workbook>();
-        internal Workbooks(Application app) { Application = app; }
-        public Application Application { get; }
-        public Workbook Add(object Template = null) { var wb = new Workbook(this); open.Add(wb); return wb; }
+        internal Workbooks() { }
+        public Workbook Add() { var wb = new Workbook(this); open.Add(wb); return wb; }
         public void Close() { foreach (var wb in open.ToArray()) wb.Close(); }
         internal void Remove(Workbook wb) => open.Remove(wb);
     }
@@ -47,7 +46,7 @@ namespace Microsoft.Office.Interop.Excel
             object ReadOnlyRecommended = null, object CreateBackup = null, XlSaveAsAccessMode AccessMode = XlSaveAsAccessMode.xlNoChange)
             => Book.SaveAs(Convert.ToString(Filename).Replace('\\', Path.DirectorySeparatorChar));
 
-        public void Close(object SaveChanges = null, object Filename = null, object RouteWorkbook = null) { owner.Remove(this); Book.Dispose(); }
+        public void Close() { owner.Remove(this); Book.Dispose(); }
     }
 
     public class Sheets
@@ -55,9 +54,8 @@ namespace Microsoft.Office.Interop.Excel
         readonly Workbook book;
         readonly List<Worksheet> sheets = new List<Worksheet>();
         internal Sheets(Workbook book) { this.book = book; }
-        public int Count => sheets.Count;
-        // 1-based, or by the sheet's name
-        public object this[object Index] => Index is string name ? sheets.Find(s => s.Name == name) : sheets[Convert.ToInt32(Index) - 1];
+        // 1-based
+        public object this[object Index] => sheets[Convert.ToInt32(Index) - 1];
         public Worksheet Add()
         {
             var ws = new Worksheet(book.Book.Worksheets.Add("Hoja" + (sheets.Count + 1)));
@@ -70,7 +68,6 @@ namespace Microsoft.Office.Interop.Excel
     {
         internal readonly IXLWorksheet Sheet;
         internal Worksheet(IXLWorksheet sheet) { Sheet = sheet; }
-        public string Name { get => Sheet.Name; set => Sheet.Name = value; }
         public void Activate() => Sheet.SetTabActive();
         public Range Cells => new Range(this, 1, 1, XLHelper.MaxRowNumber, XLHelper.MaxColumnNumber);
 
@@ -126,12 +123,12 @@ namespace Microsoft.Office.Interop.Excel
         public Range Columns => this;
         public Hyperlinks Hyperlinks => new Hyperlinks();
 
-        public object BorderAround(object LineStyle = null, XlBorderWeight Weight = XlBorderWeight.xlThin, XlColorIndex ColorIndex = XlColorIndex.xlColorIndexAutomatic, object Color = null)
+        // a thin line around the range in the automatic colour, black
+        public object BorderAround(object LineStyle = null, XlBorderWeight Weight = XlBorderWeight.xlThin, XlColorIndex ColorIndex = XlColorIndex.xlColorIndexAutomatic)
         {
             var border = Sheet.Range(Row1, Col1, Row2, Col2).Style.Border;
-            border.OutsideBorder = Weight == XlBorderWeight.xlHairline ? XLBorderStyleValues.Hair : Weight == XlBorderWeight.xlMedium ? XLBorderStyleValues.Medium
-                : Weight == XlBorderWeight.xlThick ? XLBorderStyleValues.Thick : XLBorderStyleValues.Thin;
-            border.OutsideBorderColor = Color == null ? XLColor.Black : Interior.ToColor(Color);
+            border.OutsideBorder = XLBorderStyleValues.Thin;
+            border.OutsideBorderColor = XLColor.Black;
             return true;
         }
 
@@ -172,13 +169,12 @@ namespace Microsoft.Office.Interop.Excel
     public class Hyperlinks
     {
         // Links the anchor's cells to the address (a web address or a file path).
-        public object Add(object Anchor, string Address, object SubAddress = null, object ScreenTip = null, object TextToDisplay = null)
+        public object Add(object Anchor, string Address)
         {
             var a = (Range)Anchor;
             var cell = a.Owner.Sheet.Cell(a.Row1, a.Col1);
             var target = Uri.TryCreate(Address, UriKind.Absolute, out var uri) ? uri : new Uri(Address.Replace('\\', '/'), UriKind.Relative);
-            cell.Hyperlink = new XLHyperlink(target, Convert.ToString(ScreenTip));
-            if (TextToDisplay != null) cell.Value = TextToDisplay;
+            cell.Hyperlink = new XLHyperlink(target);
             return cell.Hyperlink;
         }
     }

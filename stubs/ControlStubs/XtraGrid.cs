@@ -17,24 +17,11 @@ using DevExpress.XtraGrid.Views.Grid;
 
 namespace DevExpress.Utils
 {
-    public class AppearanceOptions
-    {
-        public bool UseFont { get; set; }
-        public bool UseForeColor { get; set; }
-        public bool UseBackColor { get; set; }
-        public bool UseTextOptions { get; set; }
-    }
-
-    // Colours and font of an element; Changed lets the owning control take them on.
+    // Kept only: DevExpress paints EvenRow only when OptionsView.EnableAppearanceEvenRow is on, which
+    // the program never sets.
     public class AppearanceObject
     {
-        Font font; Color foreColor, backColor;
-        public event EventHandler Changed;
-        public AppearanceOptions Options { get; } = new AppearanceOptions();
         public Color BackColor2 { get; set; }
-        public Font Font { get => font; set { font = value; Changed?.Invoke(this, EventArgs.Empty); } }
-        public Color ForeColor { get => foreColor; set { foreColor = value; Changed?.Invoke(this, EventArgs.Empty); } }
-        public Color BackColor { get => backColor; set { backColor = value; Changed?.Invoke(this, EventArgs.Empty); } }
     }
 }
 
@@ -51,17 +38,13 @@ namespace DevExpress.XtraGrid
         BaseView mainView;
         internal readonly DataGridView Grid = new DataGridView
         {
-            Dock = DockStyle.Fill, AutoGenerateColumns = false, ReadOnly = true, AllowUserToAddRows = false,
+            Dock = DockStyle.Fill, AutoGenerateColumns = false, AllowUserToAddRows = false,
             AllowUserToDeleteRows = false, SelectionMode = DataGridViewSelectionMode.FullRowSelect, BackgroundColor = SystemColors.Window
         };
 
         public GridControl()
         {
             Controls.Add(Grid);
-            Grid.MouseDown += (s, e) => OnMouseDown(e);
-            Grid.MouseUp += (s, e) => OnMouseUp(e);
-            Grid.MouseClick += (s, e) => OnMouseClick(e);
-            Grid.DoubleClick += (s, e) => OnDoubleClick(e);
             Grid.CellMouseDown += (s, e) =>
             {   // a right click moves the focus to the row under the mouse, as a row menu needs
                 if (e.Button == MouseButtons.Right && e.RowIndex >= 0 && e.ColumnIndex >= 0)
@@ -113,10 +96,6 @@ namespace DevExpress.XtraGrid.Views.Grid
     public class GridViewAppearances
     {
         public AppearanceObject EvenRow { get; } = new AppearanceObject();
-        public AppearanceObject OddRow { get; } = new AppearanceObject();
-        public AppearanceObject Row { get; } = new AppearanceObject();
-        public AppearanceObject HeaderPanel { get; } = new AppearanceObject();
-        public AppearanceObject FocusedRow { get; } = new AppearanceObject();
     }
 
     public class GridOptionsPrint
@@ -130,29 +109,18 @@ namespace DevExpress.XtraGrid.Views.Grid
         readonly GridView view;
         bool columnAutoWidth = true;
         internal GridOptionsView(GridView view) { this.view = view; }
-        public bool ShowGroupPanel { get; set; } = true;
         // true: the columns share the grid's width; false: each keeps its own width and the grid scrolls
         public bool ColumnAutoWidth { get => columnAutoWidth; set { columnAutoWidth = value; view.Sync(); } }
     }
 
-    public class GridOptionsBehavior
-    {
-        readonly GridView view;
-        bool editable = true;
-        internal GridOptionsBehavior(GridView view) { this.view = view; }
-        public bool Editable { get => editable; set { editable = value; view.Sync(); } }
-    }
-
     public class GridView : BaseView
     {
-        public GridView() { Columns = new GridColumnCollection(this); OptionsView = new GridOptionsView(this); OptionsBehavior = new GridOptionsBehavior(this); }
-        public GridView(GridControl grid) : this() { GridControl = grid; }
+        public GridView() { Columns = new GridColumnCollection(this); OptionsView = new GridOptionsView(this); }
 
         public GridColumnCollection Columns { get; }
         public GridViewAppearances Appearance { get; } = new GridViewAppearances();
         public GridOptionsPrint OptionsPrint { get; } = new GridOptionsPrint();
         public GridOptionsView OptionsView { get; }
-        public GridOptionsBehavior OptionsBehavior { get; }
 
         // The rows as bound: a DataTable's DefaultView (the view the grid shows), or the list itself.
         IList List => GridControl?.DataSource == null ? null : ListBindingHelper.GetList(GridControl.DataSource) as IList;
@@ -172,10 +140,17 @@ namespace DevExpress.XtraGrid.Views.Grid
         public object GetRow(int rowHandle) { var l = List; return l != null && rowHandle >= 0 && rowHandle < l.Count ? l[rowHandle] : null; }
         public DataRow GetDataRow(int rowHandle) => (GetRow(rowHandle) as DataRowView)?.Row;
 
+        // the grid's current row; the value set is kept while the grid has no rows (not yet shown)
+        int focusedRow = -1;
         public int FocusedRowHandle
         {
-            get => GridControl?.Grid.CurrentCell?.RowIndex ?? -1;
-            set { var g = GridControl?.Grid; if (g != null && value >= 0 && value < g.Rows.Count) g.CurrentCell = g.Rows[value].Cells.Cast<DataGridViewCell>().FirstOrDefault(c => c.Visible); }
+            get => GridControl?.Grid.CurrentCell?.RowIndex ?? focusedRow;
+            set
+            {
+                focusedRow = value;
+                var g = GridControl?.Grid;
+                if (g != null && value >= 0 && value < g.Rows.Count) g.CurrentCell = g.Rows[value].Cells.Cast<DataGridViewCell>().FirstOrDefault(c => c.Visible);
+            }
         }
         public DataRow GetFocusedDataRow() => GetDataRow(FocusedRowHandle);
 
@@ -189,18 +164,16 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (g == null) return;
             if (Columns.Count == 0 && List is ITypedList typed)
                 foreach (PropertyDescriptor p in typed.GetItemProperties(null))
-                    Columns.Add(new GridColumn { FieldName = p.Name, Visible = true });
+                    Columns.Add(new GridColumn(p.Name));
             g.DataSource = GridControl.DataSource;
             Sync();
         }
 
-        // Shows the columns in the grid as the view holds them: captions, visibility, shown order.
+        // Shows the columns in the grid as the view holds them: headers, visibility, shown order.
         internal void Sync()
         {
             var g = GridControl?.Grid;
             if (g == null) return;
-            g.ReadOnly = !OptionsBehavior.Editable;
-            g.AutoSizeColumnsMode = OptionsView.ColumnAutoWidth ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None;
             foreach (var c in Columns)
             {
                 if (c.GridColumnOf == null)
@@ -211,16 +184,19 @@ namespace DevExpress.XtraGrid.Views.Grid
                 }
                 c.GridColumnOf.Name = c.Name;
                 c.GridColumnOf.DataPropertyName = c.FieldName;
-                c.GridColumnOf.HeaderText = c.Caption;
+                c.GridColumnOf.HeaderText = c.FieldName;
                 c.GridColumnOf.Visible = c.Visible;
             }
             // The shown order is set by adding the columns in that order (Mono's DisplayIndex setter
             // does not move a column reliably once it is in the grid).
             var order = Columns.Where(x => x.Visible).OrderBy(x => x.VisibleIndex).Concat(Columns.Where(x => !x.Visible)).Select(x => x.GridColumnOf).ToArray();
-            if (g.Columns.Count == order.Length && order.Select((c, i) => c.Index == i && c.DisplayIndex == i).All(x => x)) return;
-            g.Columns.Clear();
-            for (int i = 0; i < order.Length; i++) order[i].DisplayIndex = i;
-            g.Columns.AddRange(order);
+            if (g.Columns.Count != order.Length || order.Where((c, i) => c.Index != i || c.DisplayIndex != i).Any())
+            {
+                g.Columns.Clear();
+                for (int i = 0; i < order.Length; i++) order[i].DisplayIndex = i;
+                g.Columns.AddRange(order);
+            }
+            g.AutoSizeColumnsMode = OptionsView.ColumnAutoWidth ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None;
         }
 
         // Moves a column to a shown position (or hides it with -1); the others close up behind it.
@@ -239,28 +215,18 @@ namespace DevExpress.XtraGrid.Columns
 {
     public class GridColumn
     {
-        string fieldName = "", name, caption;
         internal int visibleIndex = -1;
         internal GridView View;
         internal DataGridViewColumn GridColumnOf;
+        internal GridColumn(string fieldName) { FieldName = fieldName; }
 
-        public string FieldName { get => fieldName; set { fieldName = value ?? ""; View?.Sync(); } }
-        public string Name { get => name ?? "col" + fieldName; set { name = value; View?.Sync(); } }
-        public string Caption { get => caption ?? fieldName; set { caption = value; View?.Sync(); } }
-        public int VisibleIndex
-        {
-            get => visibleIndex;
-            set { if (View != null) View.SetVisibleIndex(this, value); else visibleIndex = value; }
-        }
+        public string FieldName { get; }
+        public string Name => "col" + FieldName;
+        public int VisibleIndex { get => visibleIndex; set => View.SetVisibleIndex(this, value); }
         public bool Visible
         {
             get => visibleIndex >= 0;
             set { if (value != Visible) VisibleIndex = value ? int.MaxValue : -1; }
-        }
-        public int Width
-        {
-            get => GridColumnOf?.Width ?? 75;
-            set { if (GridColumnOf != null) GridColumnOf.Width = value; }
         }
     }
 
@@ -272,19 +238,15 @@ namespace DevExpress.XtraGrid.Columns
         internal GridColumnCollection(GridView view) { this.view = view; }
 
         public int Count => items.Count;
-        public GridColumn this[int index] => items[index];
         public GridColumn this[string fieldName] => items.FirstOrDefault(c => c.FieldName == fieldName);
 
-        public GridColumn Add(GridColumn column)
+        // a new column is shown after the others
+        internal void Add(GridColumn column)
         {
-            items.Add(column);
             column.View = view;
-            int index = column.visibleIndex;
-            column.visibleIndex = -1;
-            view.SetVisibleIndex(column, index);
-            return column;
+            column.visibleIndex = items.Count(c => c.Visible);
+            items.Add(column);
         }
-        public void AddRange(GridColumn[] columns) { foreach (var c in columns) Add(c); }
         public IEnumerator<GridColumn> GetEnumerator() => items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => items.GetEnumerator();
     }

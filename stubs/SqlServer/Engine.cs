@@ -27,15 +27,15 @@ namespace SqlServerStandIn
                 case "smallint": return new SqlType { K = 'i', Size = 2 };
                 case "tinyint": return new SqlType { K = 'i', Size = 1 };
                 case "bit": return new SqlType { K = 'b', Size = 1 };
-                case "decimal": case "numeric": case "dec": return new SqlType { K = 'd', P = (byte)Arg(0, 18), S = (byte)Arg(1, 0) };
+                case "decimal": case "numeric": return new SqlType { K = 'd', P = (byte)Arg(0, 18), S = (byte)Arg(1, 0) };
                 case "money": return new SqlType { K = 'd', P = 19, S = 4 };
                 case "smallmoney": return new SqlType { K = 'd', P = 10, S = 4 };
-                case "float": case "double": return new SqlType { K = 'f', Size = 8 };
+                case "float": return new SqlType { K = 'f', Size = 8 };
                 case "real": return new SqlType { K = 'f', Size = 4 };
                 case "datetime": case "datetime2": case "smalldatetime": case "datetimeoffset": return new SqlType { K = 't' };
                 case "date": return new SqlType { K = 'D' };
                 case "uniqueidentifier": return new SqlType { K = 'g' };
-                case "varbinary": case "binary": case "image": case "blob": case "rowversion": case "timestamp":
+                case "varbinary": case "binary": case "image":
                     return new SqlType { K = 'x', Size = Arg(0, -1) > 8000 ? -1 : Arg(0, -1) };
                 default:
                     int n = name.Contains("text") || name == "xml" ? -1 : Arg(0, 4000);
@@ -51,10 +51,7 @@ namespace SqlServerStandIn
     {
         public static string ConnectionString;
         static readonly ConcurrentDictionary<string, Dictionary<string, string>> TableTypes = new ConcurrentDictionary<string, Dictionary<string, string>>(StringComparer.OrdinalIgnoreCase);
-        static Dictionary<string, string> allColumns;
         public readonly SqliteConnection Db;
-        static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
-
         public Engine()
         {
             Db = new SqliteConnection(ConnectionString); Db.Open();
@@ -114,7 +111,7 @@ namespace SqlServerStandIn
                     }
                     else if (res.CurCmd != 0) res.Count = Math.Max(0, rd.RecordsAffected);
                 }
-                if (st.Kind == "DDL") { TableTypes.Clear(); allColumns = null; }
+                if (st.Kind == "DDL") TableTypes.Clear();
                 return res;
             }
         }
@@ -169,20 +166,15 @@ namespace SqlServerStandIn
             return map.TryGetValue(col, out var d) && d != "" ? d : null;
         }
 
+        // Declared type of a column name in any table (for SUM/MIN/MAX of a column seen through an alias).
         string ColumnType(string col)
         {
-            var all = allColumns;
-            if (all == null)
+            using (var c = Db.CreateCommand())
             {
-                all = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
-                using (var c = Db.CreateCommand())
-                {
-                    c.CommandText = "SELECT p.name, p.type FROM sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table'";
-                    using (var r = c.ExecuteReader()) while (r.Read()) all.TryAdd(r.GetString(0), r.GetString(1));
-                }
-                allColumns = all;
+                c.CommandText = "SELECT p.type FROM sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table' AND p.name = $c COLLATE NOCASE";
+                c.Parameters.AddWithValue("$c", col);
+                return c.ExecuteScalar() as string;
             }
-            return all.TryGetValue(col, out var d) ? d : null;
         }
 
         static object N(object v) => v is DBNull ? null : v;
@@ -192,18 +184,15 @@ namespace SqlServerStandIn
             Db.CreateFunction("tconvert", (string t, object v) => Conv.To(t, N(v), null), true);
             Db.CreateFunction("tconvert", (string t, object v, object s) => Conv.To(t, N(v), N(s)), true);
             Db.CreateFunction("len", (object v) => N(v) == null ? null : (object)(long)Conv.Str(v).TrimEnd().Length, true);
-            Db.CreateFunction("charindex", (string a, string b) => CharIndex(a, b, 1), true);
-            Db.CreateFunction("charindex", (string a, string b, object s) => CharIndex(a, b, Convert.ToInt32(N(s) ?? 1L)), true);
+            Db.CreateFunction("charindex", (string a, string b) => a == null || b == null ? null : (object)(long)(b.IndexOf(a, StringComparison.OrdinalIgnoreCase) + 1), true);
             Db.CreateFunction("tleft", (string s, object n) => s?.Substring(0, Math.Min(s.Length, Convert.ToInt32(n))), true);
             Db.CreateFunction("tright", (string s, object n) => s?.Substring(Math.Max(0, s.Length - Convert.ToInt32(n))), true);
             Db.CreateFunction("upper", (string s) => s?.ToUpperInvariant(), true);
             Db.CreateFunction("lower", (string s) => s?.ToLowerInvariant(), true);
             Db.CreateFunction("newid", () => Guid.NewGuid().ToString().ToUpperInvariant(), false);
-            Db.CreateFunction("trancount", () => InTx ? 1L : 0L, false);
             Db.CreateFunction("serverproperty", (string p) => p?.ToLowerInvariant() switch
             {
-                "engineedition" => 3L, "productversion" => "11.0.3128.0", "edition" => "Developer Edition (64-bit)",
-                "servername" or "machinename" => "FENRODEX", _ => (object)null
+                "engineedition" => 3L, "productversion" => "11.0.3128.0", _ => (object)null
             }, true);
             Db.CreateFunction("year", (object v) => N(v) == null ? null : (object)(long)Conv.Date(v, null).Year, true);
             Db.CreateFunction("month", (object v) => N(v) == null ? null : (object)(long)Conv.Date(v, null).Month, true);
@@ -212,9 +201,6 @@ namespace SqlServerStandIn
             Db.CreateFunction("dateadd", (string p, object n, object v) => N(v) == null || N(n) == null ? null : Conv.Fmt(Conv.Add(p, Convert.ToInt32(n), Conv.Date(v, null))), true);
             Db.CreateFunction("datediff", (string p, object a, object b) => N(a) == null || N(b) == null ? null : (object)Conv.Diff(p, Conv.Date(a, null), Conv.Date(b, null)), true);
         }
-
-        static object CharIndex(string a, string b, int start) =>
-            a == null || b == null ? null : (object)(long)(b.IndexOf(a, Math.Min(b.Length, Math.Max(0, start - 1)), StringComparison.OrdinalIgnoreCase) + 1);
     }
 
     // Value conversions done the SQL Server way (CAST/CONVERT, dates kept as ISO text).
@@ -261,28 +247,25 @@ namespace SqlServerStandIn
 
         static string Unit(string p) => p.ToLowerInvariant() switch
         {
-            "yy" or "yyyy" => "year", "qq" or "q" => "quarter", "mm" or "m" => "month", "dd" or "d" or "dy" or "y" or "dayofyear" => "day",
-            "hh" => "hour", "mi" or "n" => "minute", "ss" or "s" => "second", "ms" => "millisecond", var x => x
+            "yy" or "yyyy" => "year", "mm" or "m" => "month", "dd" or "d" or "dy" or "y" or "dayofyear" => "day",
+            "hh" => "hour", "mi" or "n" => "minute", "ss" or "s" => "second", var x => x
         };
 
         public static long Part(string p, DateTime d) => Unit(p) switch
         {
-            "year" => d.Year, "quarter" => (d.Month + 2) / 3, "month" => d.Month, "day" => d.Day, "hour" => d.Hour,
-            "minute" => d.Minute, "second" => d.Second, "millisecond" => d.Millisecond, "weekday" or "dw" => (long)d.DayOfWeek + 1, _ => d.Day
+            "year" => d.Year, "month" => d.Month, "hour" => d.Hour, "minute" => d.Minute, "second" => d.Second, _ => d.Day
         };
 
         public static DateTime Add(string p, int n, DateTime d) => Unit(p) switch
         {
-            "year" => d.AddYears(n), "quarter" => d.AddMonths(3 * n), "month" => d.AddMonths(n), "hour" => d.AddHours(n),
-            "minute" => d.AddMinutes(n), "second" => d.AddSeconds(n), "millisecond" => d.AddMilliseconds(n), _ => d.AddDays(n)
+            "year" => d.AddYears(n), "month" => d.AddMonths(n), "hour" => d.AddHours(n), "minute" => d.AddMinutes(n), "second" => d.AddSeconds(n), _ => d.AddDays(n)
         };
 
         public static long Diff(string p, DateTime a, DateTime b) => Unit(p) switch
         {
-            "year" => b.Year - a.Year, "quarter" => (b.Year * 12 + b.Month - 1) / 3 - (a.Year * 12 + a.Month - 1) / 3,
-            "month" => b.Year * 12 + b.Month - a.Year * 12 - a.Month, "hour" => (long)(b.Date.AddHours(b.Hour) - a.Date.AddHours(a.Hour)).TotalHours,
-            "minute" => (long)Math.Floor((b - a).TotalMinutes), "second" => (long)Math.Floor((b - a).TotalSeconds),
-            "millisecond" => (long)(b - a).TotalMilliseconds, _ => (long)(b.Date - a.Date).TotalDays
+            "year" => b.Year - a.Year, "month" => b.Year * 12 + b.Month - a.Year * 12 - a.Month,
+            "hour" => (long)(b.Date.AddHours(b.Hour) - a.Date.AddHours(a.Hour)).TotalHours,
+            "minute" => (long)Math.Floor((b - a).TotalMinutes), "second" => (long)Math.Floor((b - a).TotalSeconds), _ => (long)(b.Date - a.Date).TotalDays
         };
     }
 }

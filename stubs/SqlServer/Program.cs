@@ -1,7 +1,6 @@
 // Stands in for SQL Server: a small TDS server on 127.0.0.1 for System.Data.SqlClient and EF6,
 // running what it gets on one SQLite file (Microsoft.Data.Sqlite).
 using System;
-using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -77,9 +76,7 @@ namespace SqlServerStandIn
     {
         static long txIds;
         readonly TcpClient client; readonly Stream net;
-        readonly BlockingCollection<(byte, byte, byte[])> inbox = new BlockingCollection<(byte, byte, byte[])>();
-        readonly object gate = new object();
-        Engine eng; int packetSize = 4096; byte packetId; long txId; bool busy, attention;
+        Engine eng; int packetSize = 4096; byte packetId; long txId;
 
         public Connection(TcpClient c) { client = c; c.NoDelay = true; net = c.GetStream(); }
 
@@ -88,13 +85,11 @@ namespace SqlServerStandIn
             try
             {
                 using (eng = new Engine())
-                {
-                    new Thread(Pump) { IsBackground = true }.Start();
-                    foreach (var (type, status, msg) in inbox.GetConsumingEnumerable())
+                    while (true)
                     {
+                        var msg = Read(out byte type, out byte status);
                         if ((status & 0x08) != 0) eng.Rollback();
                         var w = new BinaryWriter(new MemoryStream(), Encoding.Unicode);
-                        lock (gate) busy = type != 0x06;
                         switch (type)
                         {
                             case 0x12: PreLogin(w); break;
@@ -102,35 +97,16 @@ namespace SqlServerStandIn
                             case 0x01: Batch(msg, w); break;
                             case 0x03: Rpc(msg, w); break;
                             case 0x0E: Tm(msg, w); break;
-                            case 0x06: break;
+                            case 0x06: Done(w, 0xFD, 0x20, 0, 0); break; // attention: the request has already run, acknowledge it
                             default: Error(w, "Unsupported TDS message " + type); Done(w, 0xFD, 0x02, 0, 0); break;
                         }
-                        bool attn;
-                        lock (gate) { busy = false; attn = attention || type == 0x06; attention = false; }
-                        if (attn) { w = new BinaryWriter(new MemoryStream()); Done(w, 0xFD, 0x20, 0, 0); }
                         Send(((MemoryStream)w.BaseStream).ToArray());
                     }
-                }
             }
+            catch (EndOfStreamException) { }
             catch (IOException) { }
             catch (Exception ex) { Console.Error.WriteLine("connection: " + ex); }
             finally { client.Close(); }
-        }
-
-        // Reads requests; an attention (cancel) during a request interrupts SQLite, and the reply is only the attention ack.
-        void Pump()
-        {
-            try
-            {
-                while (true)
-                {
-                    var m = Read(out byte type, out byte status);
-                    lock (gate)
-                        if (type == 0x06 && busy) { attention = true; SQLitePCL.raw.sqlite3_interrupt(eng.Db.Handle); }
-                        else inbox.Add((type, status, m));
-                }
-            }
-            catch (Exception) { inbox.CompleteAdding(); }
         }
 
         byte[] ReadExact(int n)
@@ -202,7 +178,6 @@ namespace SqlServerStandIn
             int size = BitConverter.ToInt32(m, 8);
             string db = Encoding.Unicode.GetString(m, BitConverter.ToUInt16(m, 68), BitConverter.ToUInt16(m, 70) * 2);
             Env(w, 1, db == "" ? "master" : db, "master");
-            Env(w, 2, "us_english", "");
             Env(w, 7, Tds.Collation, new byte[0]);
             Token(w, 0xAD, t =>
             {
@@ -317,34 +292,14 @@ namespace SqlServerStandIn
                 return ms.ToArray();
             }
 
-            // One parameter: TYPE_INFO then value, as SQLite values (long, double, string, byte[]).
+            // One parameter (the nullable types SqlClient sends): TYPE_INFO then value, as SQLite values.
             public object Value()
             {
                 byte t = Byte(); int len;
                 switch (t)
                 {
                     case 0x1F: return null;
-                    case 0x30: return (long)Byte();
-                    case 0x34: return (long)BitConverter.ToInt16(Bytes(2));
-                    case 0x38: return (long)Int();
-                    case 0x7F: return Long();
-                    case 0x32: return Byte() != 0 ? 1L : 0L;
-                    case 0x3B: return (double)BitConverter.ToSingle(Bytes(4));
-                    case 0x3E: return BitConverter.ToDouble(Bytes(8));
-                    case 0x3D: return DateTime8(Bytes(8));
-                    case 0x3C: return Money(Bytes(8));
                     case 0x26: Byte(); len = Byte(); return len == 0 ? null : (object)Signed(Le(Bytes(len)), len);
-                }
-                return ValueN(t);
-            }
-
-            static long Signed(long v, int len) => len == 2 ? (short)v : len == 4 ? (int)v : v;
-
-            object ValueN(byte t)
-            {
-                int len;
-                switch (t)
-                {
                     case 0x68: Byte(); len = Byte(); return len == 0 ? null : (object)(Byte() != 0 ? 1L : 0L);
                     case 0x6D: Byte(); len = Byte(); return len == 0 ? null : len == 4 ? (object)(double)BitConverter.ToSingle(Bytes(4)) : BitConverter.ToDouble(Bytes(8));
                     case 0x6A: case 0x6C:
@@ -386,6 +341,7 @@ namespace SqlServerStandIn
                 throw new NotSupportedException("Parameter type 0x" + t.ToString("X2") + " is not supported.");
             }
 
+            static long Signed(long v, int len) => len == 2 ? (short)v : len == 4 ? (int)v : v;
             static string DateTime8(byte[] x) =>
                 Iso(Base1900.AddDays(BitConverter.ToInt32(x, 0)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(x, 4) / 0.3)));
             static double Money(byte[] x) => (double)(((long)BitConverter.ToInt32(x, 0) << 32 | BitConverter.ToUInt32(x, 4)) / 10000m);

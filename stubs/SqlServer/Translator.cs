@@ -6,7 +6,7 @@ using System.Text;
 
 namespace SqlServerStandIn
 {
-    // k: 'i' identifier, 's' string, 'n' number, 'p' @param, 'v' @@variable, 'o' operator
+    // k: 'i' identifier, 's' string, 'n' number, 'b' 0x binary, 'p' @param, 'v' @@variable, 'o' operator
     class Tok
     {
         public char K; public string S; public bool Q;
@@ -16,6 +16,7 @@ namespace SqlServerStandIn
         public override string ToString() => K switch
         {
             's' => "'" + S.Replace("'", "''") + "'",
+            'b' => "X'" + S + "'",
             'i' when Q => "\"" + S.Replace("\"", "\"\"") + "\"",
             _ => S
         };
@@ -54,6 +55,11 @@ namespace SqlServerStandIn
                     i++; if (i < n && s[i] == '@') i++;
                     while (i < n && (char.IsLetterOrDigit(s[i]) || s[i] == '_' || s[i] == '#' || s[i] == '$')) i++;
                     string w = s.Substring(st, i - st); r.Add(new Tok(w.StartsWith("@@") ? 'v' : 'p', w)); continue;
+                }
+                if (c == '0' && (d == 'x' || d == 'X'))
+                {
+                    i += 2; while (i < n && Uri.IsHexDigit(s[i])) i++;
+                    r.Add(new Tok('b', s.Substring(st + 2, i - st - 2))); continue;
                 }
                 if (char.IsDigit(c) || (c == '.' && char.IsDigit(d)))
                 {
@@ -142,17 +148,14 @@ namespace SqlServerStandIn
             var r = new List<Tok>();
             for (int i = 0; i < t.Count; i++)
             {
-                if (t[i].K != 'i' || i + 1 >= t.Count || !t[i + 1].Op(".")) { r.Add(t[i]); continue; }
-                var parts = new List<Tok> { t[i] }; int j = i + 1;
-                while (j < t.Count && t[j].Op("."))
+                bool prefix = t[i].K == 'i' && i + 2 < t.Count && t[i + 1].Op(".");
+                if (prefix && t[i + 2].Op(".")) { i += 2; continue; }
+                if (prefix && t[i].S.Equals("dbo", StringComparison.OrdinalIgnoreCase))
                 {
-                    if (j + 1 < t.Count && t[j + 1].Op(".")) { parts.Add(null); j++; continue; }
-                    if (j + 1 < t.Count && (t[j + 1].K == 'i' || t[j + 1].Op("*"))) { parts.Add(t[j + 1]); j += 2; } else break;
+                    if (r.Count >= 2 && r[r.Count - 1].Op(".") && r[r.Count - 2].K == 'i') r.RemoveRange(r.Count - 2, 2);
+                    i++; continue;
                 }
-                int cut = parts.FindLastIndex(p => p == null || (p.K == 'i' && p.S.Equals("dbo", StringComparison.OrdinalIgnoreCase)));
-                var keep = parts.Skip(cut + 1).ToList();
-                for (int k = 0; k < keep.Count; k++) { if (k > 0) r.Add(new Tok('o', ".")); r.Add(keep[k]); }
-                i = j - 1;
+                r.Add(t[i]);
             }
             return r;
         }
@@ -167,7 +170,7 @@ namespace SqlServerStandIn
                     string v = x.S.ToUpperInvariant();
                     t[i] = v == "@@ROWCOUNT" ? new Tok('i', "changes()") : v == "@@IDENTITY" ? new Tok('i', "last_insert_rowid()")
                         : v == "@@VERSION" ? new Tok('s', "Microsoft SQL Server 2012 (11.0.3128) stand-in on SQLite")
-                        : v == "@@SPID" ? new Tok('n', "51") : v == "@@TRANCOUNT" ? new Tok('i', "trancount()") : new Tok('i', "NULL");
+                        : new Tok('i', "NULL");
                     continue;
                 }
                 if (x.K == 'o' && x.S == "+" && ((i > 0 && t[i - 1].K == 's') || (i + 1 < t.Count && t[i + 1].K == 's'))) { t[i] = new Tok('o', "||"); continue; }
@@ -188,13 +191,11 @@ namespace SqlServerStandIn
                                 new Tok('i', "strftime('%Y-%m-%d %H:%M:%f','now'" + (u.Contains("UTC") ? ")" : ",'localtime')")), new Tok('o', ")") }); continue;
                         case "DATEADD": case "DATEDIFF": case "DATEPART": case "DATENAME":
                             if (i + 2 < t.Count && t[i + 2].K == 'i') t[i + 2] = new Tok('s', t[i + 2].S.ToLowerInvariant()); continue;
-                        case "CAST": case "CONVERT": case "TRY_CAST": case "TRY_CONVERT": Cast(t, i, u.EndsWith("CAST")); continue;
+                        case "CAST": case "CONVERT": Cast(t, i, u == "CAST"); continue;
                     }
                 }
                 if (u == "TOP" && i > 0 && (t[i - 1].Is("SELECT") || t[i - 1].Is("DISTINCT") || t[i - 1].Is("ALL"))) { Top(t, i); i--; continue; }
                 if (u == "OFFSET" && i + 2 < t.Count && (t[i + 2].Is("ROWS") || t[i + 2].Is("ROW"))) { Offset(t, i); continue; }
-                if (u == "WITH" && call && i + 2 < t.Count && (t[i + 2].Is("NOLOCK") || t[i + 2].Is("READUNCOMMITTED") || t[i + 2].Is("ROWLOCK") || t[i + 2].Is("UPDLOCK")))
-                { t.RemoveRange(i, Match(t, i + 1) - i + 1); i--; continue; }
             }
         }
 
@@ -350,13 +351,14 @@ namespace SqlServerStandIn
             string u = t[f].S.ToUpperInvariant();
             if (u == "TCONVERT") return t[f + 2].S;
             if (u == "COUNT") return "int";
+            if (u == "DATEADD") return "datetime";
             if (u == "ROW_NUMBER" || u == "RANK" || u == "DENSE_RANK") return "bigint";
             if ((u == "SUM" || u == "MIN" || u == "MAX" || u == "AVG") && t[f + 1].Op("("))
             {
                 int close = Match(t, f + 1), last = close - 1;
                 if (t[last].K != 'i') return null;
-                if (h.TryGetValue(t[last].S, out var a)) return a;
-                return columnType(t[last].S);
+                var a = h.TryGetValue(t[last].S, out var ha) ? ha : columnType(t[last].S);
+                return u == "AVG" && a != null && (a.StartsWith("dec") || a.StartsWith("num") || a.Contains("money")) ? "decimal(38,6)" : a;
             }
             return null;
         }
