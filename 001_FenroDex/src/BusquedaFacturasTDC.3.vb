@@ -70,7 +70,11 @@ Partial Public Class BusquedaFacturasTDC
     Private Async Sub BtnBuscarFacturas_Click(sender As Object, e As EventArgs) Handles BtnBuscarFacturas.Click
         LblStatus.Text = "Buscando facturas..."
         PbarCurrentRow.Visible = True
-        Await Task.Run(Sub() ProcesarFacturasUsingConcurrentRanges3())
+        Try
+            Await Task.Run(Sub() ProcesarFacturasUsingConcurrentRanges3())
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error al buscar facturas", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
         HabilitarControles()
     End Sub
 

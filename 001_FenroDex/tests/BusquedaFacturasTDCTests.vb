@@ -13,7 +13,6 @@ Public Class BusquedaFacturasTDCTests
 
     Private Shared ReadOnly Azar As New Random()
     Private Shared siguienteAnio As Integer = 2040 + Azar.Next(0, 40)
-    Private fallo As Exception
 
     Private Class Escenario
         Public Usuario As PERFILES_USUARIOS
@@ -84,9 +83,8 @@ Public Class BusquedaFacturasTDCTests
     End Function
 
     ' Opens the screen owned by a Menupr whose signed-in user is the scenario's, as the menu does.
-    Private Function Abrir(esc As Escenario) As BusquedaFacturasTDC
+    Private Shared Function Abrir(esc As Escenario) As BusquedaFacturasTDC
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
-        AddHandler Application.ThreadException, Sub(s, e) fallo = e.Exception
         Dim menu As New Menupr
         GetType(Menupr).GetField("_usuarioLoggeado", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(menu, esc.Usuario)
         Dim frm As New BusquedaFacturasTDC
@@ -103,17 +101,38 @@ Public Class BusquedaFacturasTDCTests
         Ctl(Of Button)(frm, "BtnConsultar").PerformClick()
     End Sub
 
-    ' Clicks Buscar Facturas and pumps the screen's messages until the search says "Listo".
-    Private Sub Buscar(frm As BusquedaFacturasTDC)
+    ' Controls of a form and of its children, depth first.
+    Private Shared Function Controles(padre As Control) As IEnumerable(Of Control)
+        Return padre.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Controles(c)))
+    End Function
+
+    ' The first modal window other than the screen (a dialog or message box), or Nothing.
+    Private Shared Function Dialogo() As Form
+        Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal AndAlso TypeOf f IsNot BusquedaFacturasTDC)
+    End Function
+
+    ' Clicks Buscar Facturas and pumps the screen's messages until the search says "Listo"; an
+    ' error box it shows fails the test.
+    Private Shared Sub Buscar(frm As BusquedaFacturasTDC)
         Dim boton = Ctl(Of Button)(frm, "BtnBuscarFacturas")
-        boton.PerformClick()
-        Dim limite = Date.Now.AddMinutes(2)
-        Do Until Ctl(Of ToolStripStatusLabel)(frm, "LblStatus").Text = "Listo" AndAlso boton.Enabled
-            If fallo IsNot Nothing Then Throw New Exception("La búsqueda falló", fallo)
-            Assert.True(Date.Now < limite, "La búsqueda no terminó")
-            Application.DoEvents()
-            Thread.Sleep(10)
-        Loop
+        Dim mensaje As String = Nothing
+        Using reloj As New System.Windows.Forms.Timer With {.Interval = 200}
+            AddHandler reloj.Tick, Sub()
+                                       Dim caja = Dialogo()
+                                       If caja Is Nothing Then Return
+                                       mensaje = String.Join(" ", Controles(caja).Select(Function(c) c.Text)) & caja.Text
+                                       caja.Close()
+                                   End Sub
+            reloj.Start()
+            boton.PerformClick()
+            Dim limite = Date.Now.AddMinutes(2)
+            Do Until Ctl(Of ToolStripStatusLabel)(frm, "LblStatus").Text = "Listo" AndAlso boton.Enabled
+                Assert.True(mensaje Is Nothing, mensaje)
+                Assert.True(Date.Now < limite, "La búsqueda no terminó")
+                Application.DoEvents()
+                Thread.Sleep(10)
+            Loop
+        End Using
     End Sub
 
     Private Shared Function Filas(frm As BusquedaFacturasTDC) As List(Of DataRow)
@@ -214,18 +233,12 @@ Public Class BusquedaFacturasTDCTests
             Using reloj As New System.Windows.Forms.Timer With {.Interval = 200}
                 AddHandler reloj.Tick,
                     Sub()
-                        Dim dialogo = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal AndAlso TypeOf f IsNot BusquedaFacturasTDC)
-                        If dialogo Is Nothing Then Return
+                        Dim guardar = Dialogo()
+                        If guardar Is Nothing Then Return
                         reloj.Stop()
-                        Dim controles As New List(Of Control)
-                        Dim pendientes As New Queue(Of Control)({dialogo})
-                        While pendientes.Count > 0
-                            For Each c As Control In pendientes.Dequeue().Controls
-                                controles.Add(c) : pendientes.Enqueue(c)
-                            Next
-                        End While
-                        controles.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = archivo
-                        controles.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
+                        Dim hijos = Controles(guardar).ToList()
+                        hijos.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = archivo
+                        hijos.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
                     End Sub
                 reloj.Start()
                 Ctl(Of Button)(frm, "BtnExportar").PerformClick()

@@ -50,6 +50,7 @@ Public Class TransferenciaPagosFormTests
             Application.DoEvents()
             Thread.Sleep(5)
         Loop
+        Assert.True(t.IsCompleted, "sin terminar (¿un mensaje de error abierto?)")
         t.GetAwaiter().GetResult()
     End Sub
 

@@ -128,7 +128,16 @@ namespace SqlServerStandIn
                 case "BEGIN": st.Kind = t.Count > 1 && (t[1].Is("TRAN") || t[1].Is("TRANSACTION")) ? "TX_BEGIN" : "BEGIN"; return st;
                 case "COMMIT": st.Kind = "TX_COMMIT"; return st;
                 case "ROLLBACK": st.Kind = "TX_ROLLBACK"; return st;
-                case "CREATE": if (t.Count > 1 && t[1].Is("TABLE")) { st.T = CreateTable(t); st.Kind = "DDL"; return st; } st.Kind = "DDL"; break;
+                case "CREATE":
+                    st.Kind = "DDL";
+                    if (t.Count > 1 && t[1].Is("TABLE")) { st.T = CreateTable(t); return st; }
+                    if (t.Any(x => x.Is("INDEX")))
+                    {
+                        t.RemoveAll(x => x.Is("CLUSTERED") || x.Is("NONCLUSTERED"));
+                        int end = Match(t, t.FindIndex(x => x.Op("(")));
+                        t.RemoveRange(end + 1, t.Count - end - 1);
+                    }
+                    break;
                 case "DROP": st.Kind = "DDL"; break;
                 case "ALTER":
                     if (t.Any(x => x.Is("CONSTRAINT") || x.Is("CHECK") || x.Is("NOCHECK"))) { st.Kind = "IGNORE"; return st; }
@@ -274,7 +283,7 @@ namespace SqlServerStandIn
                 var c = new List<Tok>(it);
                 c.RemoveAll(x => x.Is("CLUSTERED") || x.Is("NONCLUSTERED") || x.Is("ROWGUIDCOL") || x.Is("SPARSE"));
                 for (int k = 0; k < c.Count; k++)
-                    if ((c[k].Is("WITH") || c[k].Is("ON")) && k + 1 < c.Count && (c[k + 1].Op("(") || c[k + 1].Is("PRIMARY") || c[k + 1].S.Equals("PRIMARY", StringComparison.OrdinalIgnoreCase)))
+                    if ((c[k].Is("WITH") || c[k].Is("ON")) && k + 1 < c.Count && (c[k + 1].Op("(") || c[k + 1].S.Equals("PRIMARY", StringComparison.OrdinalIgnoreCase)))
                     { c.RemoveRange(k, c[k + 1].Op("(") ? Match(c, k + 1) - k + 1 : 2); k--; }
                 bool constraint = c[0].Is("CONSTRAINT") || c[0].Is("PRIMARY") || c[0].Is("UNIQUE") || c[0].Is("FOREIGN") || c[0].Is("CHECK") || c[0].Is("INDEX");
                 if (constraint)
