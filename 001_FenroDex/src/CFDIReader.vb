@@ -550,6 +550,7 @@ Public Class CFDIReader
                     End If
                     If reader.Name.ToLower.Equals("cfdi:retencion") Or reader.Name.ToLower.Equals("retencion") Then
                         If reader.HasAttributes Then
+                            Me.primervalor = "" : Me.segundovalor = "" : Me.tecervalor = ""
                             While reader.MoveToNextAttribute()
                                 ' primervalor, segundovalor and tecervalor hold Impuesto, Importe
                                 ' and Tasa of the Retencion currently being read.

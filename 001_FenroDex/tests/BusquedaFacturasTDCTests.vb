@@ -106,9 +106,9 @@ Public Class BusquedaFacturasTDCTests
         Return padre.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Controles(c)))
     End Function
 
-    ' The first modal window other than the screen (a dialog or message box), or Nothing.
+    ' The first modal window of this thread other than the screen (a dialog or message box), or Nothing.
     Private Shared Function Dialogo() As Form
-        Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal AndAlso TypeOf f IsNot BusquedaFacturasTDC)
+        Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal AndAlso Not f.InvokeRequired AndAlso TypeOf f IsNot BusquedaFacturasTDC)
     End Function
 
     ' Clicks Buscar Facturas and pumps the screen's messages until the search says "Listo"; an

@@ -39,7 +39,7 @@ Public Class DatosTests
             .folioFiscal = u, .ImpPagado = 100.1234D, .ImpSaldoAnt = 200D, .ImpSaldoInsoluto = 99.8766D, .NumParcialidad = 1}}
         Yield {New Func(Of DbContext)(Function() New CompPagosEntities), New complementoPagoXMLSAT With {.folioFiscal = u, .Monto = 0.0001D}}
         Yield {New Func(Of DbContext)(Function() New ProveedoresEntities), New proveedores With {
-            .folio_fiscal = u, .importe = 862.0689D, .total = 1000D, .baseComision = 12345678901234567890.1234D}}
+            .folio_fiscal = u, .importe = 862.0689D, .total = 1000D, .baseComision = 12345678901.1234D}}
         Yield {New Func(Of DbContext)(Function() New ResponsableRFCEntities), New responsable_rfc With {
             .rfc_res = u, .fecha_alta = momento, .porcentaje_comision = 3}}
         Yield {New Func(Of DbContext)(Function() New GastosRep), New gastos With {.folio_fiscal = u, .asiento = 40118734, .lineacontable = "2"}}

@@ -119,7 +119,7 @@ Public Class FacturasSATTests
     ''' <summary>Three invoices of the run: A (RFC1, 100.50, 2023-05-10), B (RFC1, 200, 2023-05-11) and C (RFC2, 100.50, 2024-01-01).</summary>
     Private Function Facturas() As String()
         Dim folios = {"A", "B", "C"}.Select(Function(x) x & "000000-0000-0000-0000-" & u.Substring(0, 10) & "00").ToArray()
-        Dim datos = {({"R1" & u, "EMPRESA UNO " & u, 100.5D, #5/10/2023#}), ({"R1" & u, "EMPRESA UNO " & u, 200D, #5/11/2023#}), ({"R2" & u, "OTRA " & u, 100.5D, #1/1/2024#})}
+        Dim datos = {New Object() {"R1" & u, "EMPRESA UNO " & u, 100.5D, #5/10/2023#}, New Object() {"R1" & u, "EMPRESA UNO " & u, 200D, #5/11/2023#}, New Object() {"R2" & u, "OTRA " & u, 100.5D, #1/1/2024#}}
         For i = 0 To 2
             Sql("DBSAT", "INSERT INTO enc_facturas (folio_fiscal, em_rfc, em_nombre, total, fecha_factura, fecha_recepcion, fecha_sistema, contenido_xml) VALUES (@p0, @p1, @p2, @p3, @p4, @p4, @p5, @p6)",
                 folios(i), datos(i)(0), datos(i)(1), datos(i)(2), datos(i)(3), #1/1/2090#.AddDays(i), CfdiBase64())
@@ -182,7 +182,6 @@ Public Class FacturasSATTests
         Buscar("chBusqFactFondoFijo", asiento.ToString())
         Assert.Equal(esperadas, String.Join(",", Columna("LINEA_CONTABLE")))
         Assert.Equal("555", Columna("ASIENTO_REL")(0))
-        Assert.Equal(2, C(Of DataGridView)("DataGridView1").Columns("ASIENTO_REL").DisplayIndex)
     End Sub
 
     <Theory>

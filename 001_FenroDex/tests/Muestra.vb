@@ -1,5 +1,8 @@
 Imports System.Text
 
+' The forms and the database tests share one configuration and one SQL Server stand-in: run them one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The sample stamped CFDI 3.3 (cfdi33.xml) shared by the tests, as the database stores it.
 ''' </summary>

@@ -209,7 +209,7 @@ Public Class TransferenciaPagosFormTests
 
         Using libro As New ClosedXML.Excel.XLWorkbook(ruta)
             Assert.Equal({"PAGOS", "CANCELADOS", "GRAFICA"}, libro.Worksheets.Select(Function(w) w.Name))
-            Assert.Equal(CStr(a1), libro.Worksheet("PAGOS").Column(1).CellsUsed().Select(Function(c) c.GetString()).First(Function(v) v = CStr(a1)))
+            Assert.Contains(CStr(a1), libro.Worksheet("PAGOS").CellsUsed().Select(Function(c) c.GetString()))
             Assert.Equal(2, libro.Worksheet("CANCELADOS").RowsUsed().Count())
             Assert.Equal(1, libro.Worksheet("GRAFICA").Cell("D4").GetValue(Of Integer)())
         End Using

@@ -5,6 +5,7 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
 using Microsoft.Data.Sqlite;
+using System.Text.RegularExpressions;
 
 namespace SqlServerStandIn
 {
@@ -160,6 +161,12 @@ namespace SqlServerStandIn
                 {
                     c.CommandText = "SELECT name, type FROM pragma_table_info($t)"; c.Parameters.AddWithValue("$t", t);
                     using (var r = c.ExecuteReader()) while (r.Read()) m[r.GetString(0)] = r.GetString(1);
+                }
+                using (var c = Db.CreateCommand())
+                {
+                    c.CommandText = "SELECT sql FROM sqlite_master WHERE type = 'table' AND name = $t COLLATE NOCASE"; c.Parameters.AddWithValue("$t", t);
+                    foreach (Match x in Regex.Matches(c.ExecuteScalar() as string ?? "", @"[\[""]?(\w+)[\]""]? INTEGER PRIMARY KEY AUTOINCREMENT /\*(\w+)\*/"))
+                        m[x.Groups[1].Value] = x.Groups[2].Value;
                 }
                 return m;
             });

@@ -300,7 +300,8 @@ namespace SqlServerStandIn
                     {
                         rest.RemoveRange(idn, idn + 1 < rest.Count && rest[idn + 1].Op("(") ? Match(rest, idn + 1) - idn + 1 : 1);
                         int pk = rest.FindIndex(x => x.Is("PRIMARY")); if (pk >= 0) rest.RemoveRange(pk, 2);
-                        type = "INTEGER PRIMARY KEY AUTOINCREMENT";
+                        // SQLite's rowid alias must be declared INTEGER: a comment keeps the T-SQL type for DeclType.
+                        type = "INTEGER PRIMARY KEY AUTOINCREMENT /*" + type + "*/";
                     }
                     int col = rest.FindIndex(x => x.Is("COLLATE")); if (col >= 0) rest.RemoveRange(col, 2);
                     if (type.Contains("char") || type.Contains("text")) type += " COLLATE NOCASE";
