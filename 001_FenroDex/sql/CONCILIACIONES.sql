@@ -93,7 +93,7 @@ CREATE TABLE TRANSFERENCIAPAGOS_CANCELADOS (
     cancela_asiento int NULL,
     cancelado_por_asiento int NULL,
     asientorelacionado varchar(50) NULL,
-    cantidad_de_facturas smallint NOT NULL,
+    cantidad_de_facturas smallint NULL,
     metodo_pago varchar(50) NULL,
     forma_de_pago varchar(50) NULL,
     UUID_Complemento varchar(500) NULL,

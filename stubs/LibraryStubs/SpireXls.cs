@@ -25,6 +25,20 @@ namespace Spire.Xls
         // The file is read as an Open XML workbook whatever the version named.
         public void LoadFromFile(string fileName, ExcelVersion version)
         {
+            // EPPlus 4 writes a sheet's cells unprefixed, so sheets saved with a prefixed SpreadsheetML
+            // namespace (as ClosedXML saves them) are first rewritten with it as the default namespace.
+            using (var zip = System.IO.Compression.ZipFile.Open(fileName, System.IO.Compression.ZipArchiveMode.Update))
+                foreach (var entry in zip.Entries.Where(e => e.FullName.StartsWith("xl/worksheets/") && e.FullName.EndsWith(".xml")).ToList())
+                {
+                    System.Xml.Linq.XDocument doc;
+                    using (var s = entry.Open()) doc = System.Xml.Linq.XDocument.Load(s);
+                    var ns = doc.Root.Name.NamespaceName;
+                    System.Xml.Linq.Extensions.Attributes(doc.Descendants()).Where(a => a.IsNamespaceDeclaration && a.Value == ns).ToList().ForEach(a => a.Remove());
+                    doc.Root.SetAttributeValue("xmlns", ns);
+                    var name = entry.FullName;
+                    entry.Delete();
+                    using (var s = zip.CreateEntry(name).Open()) doc.Save(s, System.Xml.Linq.SaveOptions.DisableFormatting);
+                }
             _package = new ExcelPackage(new FileInfo(fileName));
             Worksheets = new WorksheetsCollection(_package.Workbook.Worksheets.Select(w => new Worksheet(w)).ToList());
         }

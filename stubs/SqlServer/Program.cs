@@ -354,7 +354,7 @@ namespace SqlServerStandIn
             w.Write((byte)0x81); w.Write((ushort)cols.Count);
             foreach (var c in cols)
             {
-                var t = c.Type; w.Write(0u); w.Write((ushort)1);
+                var t = c.Type; w.Write(0u); w.Write((ushort)9); // nullable, updatability unknown
                 switch (t.K)
                 {
                     case 'i': w.Write((byte)0x26); w.Write((byte)t.Size); break;
