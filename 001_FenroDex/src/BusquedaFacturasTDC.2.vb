@@ -506,10 +506,10 @@ Partial Public Class BusquedaFacturasTDC
                         rdb.SaveChanges()
 
                         Dim noEncontrados = (From reportes In TablaTDC.Rows.Cast(Of DataRow)()
-                                             Where CType(reportes.Item("STATUS"), String) = "NO ENCONTRADO").Count
+                                             Where Convert.ToString(reportes.Item("STATUS")) = "NO ENCONTRADO").Count
 
                         Dim encontrados = (From reportes As DataRow In TablaTDC.Rows.Cast(Of DataRow)()
-                                           Where CType(reportes.Item("STATUS"), String) = "PROCESADO").Count
+                                           Where Convert.ToString(reportes.Item("STATUS")) = "PROCESADO").Count
 
                         If InvokeRequired Then
                             Invoke(Sub()

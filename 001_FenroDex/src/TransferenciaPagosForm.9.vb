@@ -266,7 +266,7 @@ Partial Public Class TransferenciaPagosForm
     End Sub
 
     Private Async Sub TsmFacturasRelacionadas_Click(sender As Object, e As EventArgs) Handles TsmFacturasRelacionadas.Click
-        Dim folios As String = InputBox("Folio fiscal de la(s) factura(s) relacionada(s), separados por coma:", "Facturas relacionadas")
+        Dim folios As String = InputBox("Folios fiscales relacionados, separados por coma:", "Facturas relacionadas")
         If folios.Trim = "" Then Exit Sub
         Try
             Await RelacionarFacturas(folios)

@@ -57,7 +57,7 @@ Public Class BusquedaFacturasTDCTests
     Private Shared Function NuevoCargo(payId As String, periodo As String, importe As Decimal, texto As String, Optional folio As String = Nothing) As Long
         Using db As New ReportesTDCEntities
             Dim cargo = db.REPORTES_TDC.Add(New REPORTES_TDC With {.FECHA = Date.Now, .CAT3 = payId, .PERIODO = periodo, .IMPORTE = importe,
-                                            .TEXTO = texto, .STATUS = "PENDIENTE", .FOLIO_FISCAL = folio})
+                                            .TEXTO = texto, .FOLIO_FISCAL = folio})
             db.SaveChanges()
             Return cargo.ID_PAGO
         End Using
@@ -307,7 +307,7 @@ Public Class BusquedaFacturasTDCTests
     End Sub
 
     <Fact>
-    Public Sub EstatusYFechas_IngresoRfcInvalidoYSoloFacturasDel18AlDia17()
+    Public Sub EstatusYFechas_IngresoRfcInvalidoSinCategoriaIntactoYSoloFacturasDel18AlDia17()
         Dim esc = NuevoEscenario()
         Dim payId = NuevoPayId(esc.CatId, esc, "PESOS", 0, 0)
         Dim periodo = esc.Anio & "03"
@@ -317,6 +317,7 @@ Public Class BusquedaFacturasTDCTests
         Dim desde = NuevoCargo(payId, periodo, -200, esc.Rfc)
         Dim hasta = NuevoCargo(payId, periodo, -300, esc.Rfc)
         Dim despues = NuevoCargo(payId, periodo, -400, esc.Rfc)
+        Dim sinCategoria = NuevoCargo(Nothing, periodo, -200, esc.Rfc)
         NuevaFactura(esc.Rfc, 500, New Date(esc.Anio, 3, 5))
         NuevaFactura(esc.Rfc, 100, New Date(esc.Anio, 2, 17, 23, 59, 0))
         Dim f200 = NuevaFactura(esc.Rfc, 200, New Date(esc.Anio, 2, 18))
@@ -327,8 +328,8 @@ Public Class BusquedaFacturasTDCTests
             Consultar(frm, "MARZO", esc.Anio, "MARZO", esc.Anio)
             Buscar(frm)
 
-            Assert.Equal({"INGRESO", "RFC INVALIDO", "NO ENCONTRADO", "PROCESADO", "PROCESADO", "NO ENCONTRADO"},
-                         {ingreso, sinRfc, antes, desde, hasta, despues}.Select(Function(c) Estatus(frm, c)))
+            Assert.Equal({"INGRESO", "RFC INVALIDO", "NO ENCONTRADO", "PROCESADO", "PROCESADO", "NO ENCONTRADO", ""},
+                         {ingreso, sinRfc, antes, desde, hasta, despues, sinCategoria}.Select(Function(c) Estatus(frm, c)))
             Assert.Equal({"", "", "", f200, f300, ""}, {ingreso, sinRfc, antes, desde, hasta, despues}.Select(AddressOf FolioGuardado))
         End Using
     End Sub

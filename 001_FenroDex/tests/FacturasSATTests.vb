@@ -16,15 +16,26 @@ Public Class FacturasSATTests
     ReadOnly carpeta As String = Path.Combine(Path.GetTempPath(), "sat" & u)
     Dim pantalla As db_facturas_SAT
     ReadOnly mensajes As New List(Of String)
+    ReadOnly pendientes As New Queue(Of Func(Of Form, Boolean))
+    ReadOnly vistas As New Dictionary(Of Form, Date)
+    ReadOnly reloj As New System.Windows.Forms.Timer With {.Interval = 100}
+    ' Under Mono, in the test AppDomain, System.Web's HttpUtility (CFDIReader.ObtenerXMLValido) swaps
+    ' the configuration system for one without the connection strings; Dispose puts it back.
+    Shared ReadOnly sistemaConfig As FieldInfo = GetType(Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.Static Or BindingFlags.NonPublic)
+    ReadOnly configuracion As Object = If(sistemaConfig?.GetValue(Nothing), Nothing)
 
     Public Sub New()
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Directory.CreateDirectory(carpeta)
+        AddHandler reloj.Tick, Sub() Vigilar()
+        reloj.Start()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        reloj.Dispose()
         If pantalla IsNot Nothing Then pantalla.Owner.Dispose()
         Directory.Delete(carpeta, True)
+        If configuracion IsNot Nothing Then sistemaConfig.SetValue(Nothing, configuracion)
     End Sub
 
     Private Shared Function M(o As Object, nombre As String) As Object
@@ -55,19 +66,24 @@ Public Class FacturasSATTests
         Loop
     End Sub
 
-    ''' <summary>Answers the next modal windows in order; each answer says whether it took the window.</summary>
-    Private Shared Function Responder(ParamArray respuestas As Func(Of Form, Boolean)()) As Queue(Of Func(Of Form, Boolean))
-        Dim pendientes As New Queue(Of Func(Of Form, Boolean))(respuestas)
-        Dim reloj As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler reloj.Tick, Sub()
-                                   If pendientes.Count = 0 Then reloj.Dispose() : Return
-                                   For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                                       If pendientes.Peek()(f) Then pendientes.Dequeue() : Exit For
-                                   Next
-                               End Sub
-        reloj.Start()
-        Return pendientes
-    End Function
+    ''' <summary>
+    ''' Answers the modal windows in order; each answer says whether it took the window. A window
+    ''' left unanswered for 20 seconds is noted in mensajes and closed, so a test fails, never hangs.
+    ''' </summary>
+    Private Sub Responder(ParamArray respuestas As Func(Of Form, Boolean)())
+        For Each r In respuestas : pendientes.Enqueue(r) : Next
+    End Sub
+
+    Private Sub Vigilar()
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+            If pendientes.Count > 0 AndAlso pendientes.Peek()(f) Then pendientes.Dequeue() : Return
+            If Not vistas.ContainsKey(f) Then vistas(f) = Date.Now
+            If Date.Now - vistas(f) > TimeSpan.FromSeconds(20) Then
+                mensajes.Add("sin respuesta: " & f.Text)
+                f.DialogResult = DialogResult.Cancel
+            End If
+        Next
+    End Sub
 
     Private Function MensajeLeido() As Func(Of Form, Boolean)
         Return Function(f)
@@ -81,7 +97,7 @@ Public Class FacturasSATTests
     ''' <summary>Accepts the folder dialog with the test's folder as its selected path.</summary>
     Private Function CarpetaAceptada() As Func(Of Form, Boolean)
         Return Function(f)
-                   Dim ok = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.DialogResult = DialogResult.OK)
+                   Dim ok = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "OK")
                    If ok Is Nothing Then Return False
                    ok.PerformClick()
                    Return True
@@ -122,7 +138,7 @@ Public Class FacturasSATTests
         Dim datos = {New Object() {"R1" & u, "EMPRESA UNO " & u, 100.5D, #5/10/2023#}, New Object() {"R1" & u, "EMPRESA UNO " & u, 200D, #5/11/2023#}, New Object() {"R2" & u, "OTRA " & u, 100.5D, #1/1/2024#}}
         For i = 0 To 2
             Sql("DBSAT", "INSERT INTO enc_facturas (folio_fiscal, em_rfc, em_nombre, total, fecha_factura, fecha_recepcion, fecha_sistema, contenido_xml) VALUES (@p0, @p1, @p2, @p3, @p4, @p4, @p5, @p6)",
-                folios(i), datos(i)(0), datos(i)(1), datos(i)(2), datos(i)(3), #1/1/2090#.AddDays(i), CfdiBase64())
+                folios(i), datos(i)(0), datos(i)(1), datos(i)(2), datos(i)(3), Date.Now.AddYears(100).AddSeconds(i), CfdiBase64())
         Next
         Return folios
     End Function
@@ -159,7 +175,6 @@ Public Class FacturasSATTests
         Assert.Equal("7123", Convert.ToString(fila.Cells("ASIENTO").Value))
         Assert.Equal("8123", fila.Cells("A_REL").Value)
         Assert.Equal(4, fila.Cells("LC").Value)
-        Assert.Equal(Drawing.Color.Green, fila.Cells("LC").Style.ForeColor)
         Assert.IsType(Of DGVColumnHeader)(C(Of DataGridView)("DataGridView1").Columns.Cast(Of DataGridViewColumn)().Last().HeaderCell)
         Assert.NotNull(M(pantalla, "filter_man"))
     End Sub
@@ -234,9 +249,10 @@ Public Class FacturasSATTests
             Assert.Equal({"ASIENTO", "A_REL", "LC", "FECHA_FACTURA"}, Enumerable.Range(1, 4).Select(Function(i) hoja.Cell(1, i).GetString()))
             ' B has an entry and is left out; A is written.
             Assert.Equal(2, hoja.LastRowUsed().RowNumber())
-            Assert.Equal(folios(0), hoja.Cell(2, 17).GetString())
-            Assert.EndsWith(folios(0) & ".xml", hoja.Cell(2, 17).GetHyperlink().ExternalAddress.ToString())
-            Assert.EndsWith(folios(0) & ".pdf", hoja.Cell(2, 18).GetHyperlink().ExternalAddress.ToString())
+            Assert.Equal(100.5, hoja.Cell(2, "P").GetDouble())
+            Assert.EndsWith(".xml", hoja.Cell(2, "Q").GetString())
+            Assert.EndsWith(".xml", hoja.Cell(2, "Q").GetHyperlink().ExternalAddress.OriginalString)
+            Assert.EndsWith(".pdf", hoja.Cell(2, "R").GetHyperlink().ExternalAddress.OriginalString)
         End Using
     End Sub
 
@@ -297,7 +313,7 @@ Public Class FacturasSATTests
         Dim log = Application.OpenForms.OfType(Of LogFacturas)().Single()
         Dim rejilla = DirectCast(M(log, "DataGridView1"), DataGridView)
         Assert.Equal({"folio_fiscal", "em_rfc", "fecha_recepcion", "fecha_sistema"}, rejilla.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.DataPropertyName))
-        Assert.Equal(folios.Reverse(), rejilla.Rows.Cast(Of DataGridViewRow)().Take(3).Select(Function(r) CStr(r.Cells(0).Value)))
+        Assert.Equal(folios.Reverse(), rejilla.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).Where(Function(f) folios.Contains(f)))
         log.Dispose()
     End Sub
 

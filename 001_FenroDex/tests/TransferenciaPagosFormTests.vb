@@ -15,7 +15,18 @@ Public Class TransferenciaPagosFormTests
     Shared dias As Integer
     ReadOnly dia As Date = New Date(Anio, 1, 1).AddDays(Interlocked.Increment(dias))
 
+    ReadOnly mensajes As New List(Of String)
+    ReadOnly vigia As New System.Windows.Forms.Timer With {.Interval = 200}
+
     Sub New()
+        ' An error shown in a message box would wait for a click: it is noted and closed instead.
+        AddHandler vigia.Tick, Sub()
+                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name.Contains("MessageBox")).ToList()
+                                       mensajes.Add(Convert.ToString(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)))
+                                       f.BeginInvoke(New Action(AddressOf f.Close))
+                                   Next
+                               End Sub
+        vigia.Start()
         Dim usuario As New PERFILES_USUARIOS With {.IdUsuario = 7, .Usuario = "pruebas"}
         usuario.PERFILES_GRUPOS.Add(New PERFILES_GRUPOS With {.IdGrupo = 1})
         GetType(Menupr).GetField("_usuarioLoggeado", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(menu, usuario)
@@ -25,8 +36,10 @@ Public Class TransferenciaPagosFormTests
     End Sub
 
     Sub Dispose() Implements IDisposable.Dispose
+        vigia.Stop()
         forma.Close()
         menu.Dispose()
+        Assert.Empty(mensajes)
     End Sub
 
 #Region "Ayudas"
