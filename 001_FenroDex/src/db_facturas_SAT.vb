@@ -270,22 +270,22 @@ Partial Public Class db_facturas_SAT
             End If
             ' The date text is read by position: characters 3–4 give the month and 6–9 the year,
             ' which requires a two-digit day and month laid out day/month/year.
-            If Not IsDBNull(fila.Cells(1).Value) Then
-                anio = fila.Cells(1).Value.ToString().Substring(6, 4)
+            If Not IsDBNull(fila.Cells(3).Value) Then
+                anio = fila.Cells(3).Value.ToString().Substring(6, 4)
             End If
-            If Not IsDBNull(fila.Cells(1).Value) Then
-                mes = fila.Cells(1).Value.ToString().Substring(3, 2)
+            If Not IsDBNull(fila.Cells(3).Value) Then
+                mes = fila.Cells(3).Value.ToString().Substring(3, 2)
             End If
             ' anio, mes, archivo and archivoAux are declared outside the loop, so a DBNull cell
             ' keeps the previous exported row's value. The folder is reset on every row.
-            If Not IsDBNull(fila.Cells(4).Value) Then
-                carpeta = CStr(fila.Cells(4).Value)
+            If Not IsDBNull(fila.Cells(6).Value) Then
+                carpeta = CStr(fila.Cells(6).Value)
             End If
-            If Not IsDBNull(fila.Cells(14).Value) Then
-                archivo = fila.Cells(14).Value
+            If Not IsDBNull(fila.Cells(16).Value) Then
+                archivo = fila.Cells(16).Value
             End If
-            If Not IsDBNull(fila.Cells(15).Value) Then
-                archivoAux = fila.Cells(15).Value
+            If Not IsDBNull(fila.Cells(17).Value) Then
+                archivoAux = fila.Cells(17).Value
             End If
 
             For Each columna As DataGridViewColumn In DataGridView1.Columns

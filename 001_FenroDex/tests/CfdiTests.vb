@@ -3,6 +3,11 @@ Imports System.Xml.Serialization
 Imports Mictlanix.CFDv33
 
 Public Class CfdiTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ConfiguracionDelPrograma()
+    End Sub
 
     <Fact>
     Sub LeerXMLLeeUnCfdi33EnBase64()

@@ -19,13 +19,10 @@ Public Class FacturasSATTests
     ReadOnly pendientes As New Queue(Of Func(Of Form, Boolean))
     ReadOnly vistas As New Dictionary(Of Form, Date)
     ReadOnly reloj As New System.Windows.Forms.Timer With {.Interval = 100}
-    ' Under Mono, in the test AppDomain, System.Web's HttpUtility (CFDIReader.ObtenerXMLValido) swaps
-    ' the configuration system for one without the connection strings; Dispose puts it back.
-    Shared ReadOnly sistemaConfig As FieldInfo = GetType(Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.Static Or BindingFlags.NonPublic)
-    ReadOnly configuracion As Object = If(sistemaConfig?.GetValue(Nothing), Nothing)
 
     Public Sub New()
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        ConfiguracionDelPrograma()
         Directory.CreateDirectory(carpeta)
         AddHandler reloj.Tick, Sub() Vigilar()
         reloj.Start()
@@ -35,7 +32,7 @@ Public Class FacturasSATTests
         reloj.Dispose()
         If pantalla IsNot Nothing Then pantalla.Owner.Dispose()
         Directory.Delete(carpeta, True)
-        If configuracion IsNot Nothing Then sistemaConfig.SetValue(Nothing, configuracion)
+        ConfiguracionDelPrograma()
     End Sub
 
     Private Shared Function M(o As Object, nombre As String) As Object
@@ -251,8 +248,12 @@ Public Class FacturasSATTests
             Assert.Equal(2, hoja.LastRowUsed().RowNumber())
             Assert.Equal(100.5, hoja.Cell(2, "P").GetDouble())
             Assert.EndsWith(".xml", hoja.Cell(2, "Q").GetString())
-            Assert.EndsWith(".xml", hoja.Cell(2, "Q").GetHyperlink().ExternalAddress.OriginalString)
-            Assert.EndsWith(".pdf", hoja.Cell(2, "R").GetHyperlink().ExternalAddress.OriginalString)
+            ' The links lead to <year>\<RFC>\<month>\<folio fiscal>.xml and .pdf.
+            For Each col In {"Q.xml", "R.pdf"}
+                Dim liga = hoja.Cell(2, col.Substring(0, 1)).GetHyperlink().ExternalAddress.OriginalString.Replace("/", "\")
+                Assert.Contains("\R1" & u & "\", liga)
+                Assert.EndsWith("\" & folios(0) & col.Substring(1), liga)
+            Next
         End Using
     End Sub
 

@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Text
 
 ' The forms and the database tests share one configuration and one SQL Server stand-in: run them one at a time.
@@ -15,5 +16,16 @@ Module Muestra
     Function CfdiBase64() As String
         Return Convert.ToBase64String(Encoding.UTF8.GetBytes(CfdiXml()))
     End Function
+
+    ''' <summary>
+    ''' Under Mono, outside the default AppDomain (as in the test host), System.Web's HttpUtility
+    ''' (CFDIReader.ObtenerXMLValido) puts in a web configuration system that has no connection
+    ''' strings. The tests that reach it put back the program's own (client) configuration.
+    ''' </summary>
+    Sub ConfiguracionDelPrograma()
+        Dim campo = GetType(Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.Static Or BindingFlags.NonPublic)
+        If campo Is Nothing OrElse campo.GetValue(Nothing).GetType().Name = "ClientConfigurationSystem" Then Return
+        campo.SetValue(Nothing, Activator.CreateInstance(campo.FieldType.Assembly.GetType("System.Configuration.ClientConfigurationSystem"), True))
+    End Sub
 
 End Module
