@@ -21,7 +21,7 @@ Public Class FacturasSATTests
     ReadOnly reloj As New System.Windows.Forms.Timer With {.Interval = 100}
 
     Public Sub New()
-        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        FormulariosEnEsteHilo()
         ConfiguracionDelPrograma()
         Directory.CreateDirectory(carpeta)
         AddHandler reloj.Tick, Sub() Vigilar()

@@ -28,4 +28,20 @@ Module Muestra
         campo.SetValue(Nothing, Activator.CreateInstance(campo.FieldType.Assembly.GetType("System.Configuration.ClientConfigurationSystem"), True))
     End Sub
 
+    ''' <summary>
+    ''' Under Mono, WindowsFormsSynchronizationContext posts every await's continuation to one control
+    ''' made on the first thread that used it, while xunit may run a later test on another thread,
+    ''' the one whose messages the test pumps: the control is made again on this thread.
+    ''' </summary>
+    Sub FormulariosEnEsteHilo()
+        Dim campo = GetType(WindowsFormsSynchronizationContext).GetField("invoke_control", BindingFlags.Static Or BindingFlags.NonPublic)
+        Dim actual = If(campo Is Nothing, Nothing, CType(campo.GetValue(Nothing), Control))
+        If actual IsNot Nothing AndAlso actual.InvokeRequired Then
+            Dim nuevo As New Control()
+            nuevo.CreateControl()
+            campo.SetValue(Nothing, nuevo)
+        End If
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+    End Sub
+
 End Module

@@ -19,6 +19,7 @@ Public Class TransferenciaPagosFormTests
     ReadOnly vigia As New System.Windows.Forms.Timer With {.Interval = 200}
 
     Sub New()
+        FormulariosEnEsteHilo()
         ' An error shown in a message box would wait for a click: it is noted and closed instead.
         AddHandler vigia.Tick, Sub()
                                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name.Contains("MessageBox")).ToList()
