@@ -269,10 +269,10 @@ Public Class TransferenciaPagosFormTests
 
         forma.TsmFacturasDeReposicion.PerformClick()
 
-        Dim sat = Application.OpenForms.OfType(Of db_facturas_SAT).Single()
+        ' Opened with the same Menupr as its Owner (other tests' screens may still be open).
+        Dim sat = Application.OpenForms.OfType(Of db_facturas_SAT).Single(Function(f) f.Owner Is menu)
         Try
             Assert.True(sat.chBusqFactFondoFijo.Checked)
-            Assert.Same(menu, sat.Owner)
             Dim limite = Date.Now.AddSeconds(30)
             Do While sat.DataGridView1.RowCount = 0 AndAlso Date.Now < limite
                 Application.DoEvents()
