@@ -30,16 +30,23 @@ Partial Public Class TransferenciaPagosForm
         date1.DateTime = DateTime.Today
         date2.DateTime = DateTime.Today
 
-        ' The PayIds offered are the codes configured for the CAT3 column, which the query filters.
         Using ctx As New PerfilesEntities
-            Dim codigos = (From p In ctx.PERFILES_PAYIDS Join c In ctx.PERFILES_CATS On p.CatId Equals c.CatId
-                           Where c.Codigo.ToUpper = "CAT3" Select p.PayIdCode).Distinct().OrderBy(Function(x) x).ToList()
+            Dim codigos = PayIdsCat3(ctx).Select(Function(p) p.PayIdCode).Distinct().OrderBy(Function(x) x).ToList()
             ListaPayIds = codigos.Select(Function(x) New PayIdEntry With {.PayIdCode = x}).ToList()
         End Using
         For Each payId As PayIdEntry In ListaPayIds
             CheckedComboBoxEdit1.Properties.Items.Add(payId.PayIdCode)
         Next
     End Sub
+
+    ''' <summary>
+    ''' The PayIds configured for the CAT3 column, which the payment query filters: the ones offered
+    ''' on load and the recovery profiles of the rows shown.
+    ''' </summary>
+    Private Shared Function PayIdsCat3(ctx As PerfilesEntities) As IQueryable(Of PERFILES_PAYIDS)
+        Return From p In ctx.PERFILES_PAYIDS Join c In ctx.PERFILES_CATS On p.CatId Equals c.CatId
+               Where c.Codigo.ToUpper = "CAT3" Select p
+    End Function
 
     Private Async Sub BtnConsultar_Click(sender As Object, e As EventArgs) Handles BtnConsultar.Click
         Try
@@ -62,8 +69,7 @@ Partial Public Class TransferenciaPagosForm
         Using ctx As New PerfilesEntities
             For Each row As DataRow In tabla.Rows
                 Dim cat3 As String = Convert.ToString(row("cat3")).Trim.ToLower
-                Dim perfil = (From p In ctx.PERFILES_PAYIDS Join c In ctx.PERFILES_CATS On p.CatId Equals c.CatId
-                              Where c.Codigo.ToUpper = "CAT3" And p.PayIdCode.ToLower = cat3 Select p).FirstOrDefault
+                Dim perfil = PayIdsCat3(ctx).FirstOrDefault(Function(p) p.PayIdCode.ToLower = cat3)
                 If perfil IsNot Nothing Then
                     row("recuperacion") = perfil.Recuperacion
                     Dim responsableId As Integer = perfil.Responsable

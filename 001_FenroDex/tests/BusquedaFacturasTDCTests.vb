@@ -85,8 +85,7 @@ Public Class BusquedaFacturasTDCTests
     ' Opens the screen owned by a Menupr whose signed-in user is the scenario's, as the menu does.
     Private Shared Function Abrir(esc As Escenario) As BusquedaFacturasTDC
         FormulariosEnEsteHilo()
-        Dim menu As New Menupr
-        GetType(Menupr).GetField("_usuarioLoggeado", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(menu, esc.Usuario)
+        Dim menu = MenuConUsuario(esc.Usuario)
         Dim frm As New BusquedaFacturasTDC
         frm.Show(menu)
         Application.DoEvents()

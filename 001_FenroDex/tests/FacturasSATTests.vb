@@ -102,10 +102,9 @@ Public Class FacturasSATTests
     End Function
 
     Private Sub Abrir(idGrupo As Integer)
-        Dim menu As New Menupr
         Dim usuario As New PERFILES_USUARIOS With {.Usuario = "u" & u}
         usuario.PERFILES_GRUPOS.Add(New PERFILES_GRUPOS With {.IdGrupo = idGrupo})
-        menu.GetType().GetField("_usuarioLoggeado", Bf).SetValue(menu, usuario)
+        Dim menu = MenuConUsuario(usuario)
         pantalla = New db_facturas_SAT
         pantalla.Show(menu)
         C(Of FolderBrowserDialog)("FolderBrowserDialog1").SelectedPath = carpeta

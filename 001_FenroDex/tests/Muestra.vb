@@ -44,4 +44,13 @@ Module Muestra
         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
     End Sub
 
+    ''' <summary>
+    ''' A Menupr whose signed-in user is the one given, as the sign-in leaves it, to own a screen.
+    ''' </summary>
+    Function MenuConUsuario(usuario As PERFILES_USUARIOS) As Menupr
+        Dim menu As New Menupr
+        GetType(Menupr).GetField("_usuarioLoggeado", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(menu, usuario)
+        Return menu
+    End Function
+
 End Module

@@ -10,7 +10,7 @@ Public Class TransferenciaPagosFormTests
 
     Shared ReadOnly Azar As New Random()
     Shared ReadOnly Anio As Integer = 2100 + Azar.Next(700)
-    ReadOnly menu As New Menupr()
+    ReadOnly menu As Menupr
     ReadOnly forma As TransferenciaPagosForm
     Shared dias As Integer
     ReadOnly dia As Date = New Date(Anio, 1, 1).AddDays(Interlocked.Increment(dias))
@@ -30,7 +30,7 @@ Public Class TransferenciaPagosFormTests
         vigia.Start()
         Dim usuario As New PERFILES_USUARIOS With {.IdUsuario = 7, .Usuario = "pruebas"}
         usuario.PERFILES_GRUPOS.Add(New PERFILES_GRUPOS With {.IdGrupo = 1})
-        GetType(Menupr).GetField("_usuarioLoggeado", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(menu, usuario)
+        menu = MenuConUsuario(usuario)
         forma = New TransferenciaPagosForm()
         forma.Show(menu)
         Application.DoEvents()
