@@ -64,7 +64,12 @@ Partial Public Class BusquedaFacturasTDC
 
     Private Sub BtnConsultar_Click(sender As Object, e As EventArgs) Handles BtnConsultar.Click
         TablaTDC = Nothing
-        ProcesarFacturasUsingConcurrentRanges3(True)
+        Try
+            ProcesarFacturasUsingConcurrentRanges3(True)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error al buscar facturas", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            HabilitarControles()
+        End Try
     End Sub
 
     Private Async Sub BtnBuscarFacturas_Click(sender As Object, e As EventArgs) Handles BtnBuscarFacturas.Click

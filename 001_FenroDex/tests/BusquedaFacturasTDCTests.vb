@@ -97,7 +97,8 @@ Public Class BusquedaFacturasTDCTests
         Ctl(Of NumericUpDown)(frm, "TxtAnyoInicial").Value = anioInicial
         Ctl(Of ComboBox)(frm, "CmbPeriodoFinal").SelectedItem = mesFinal
         Ctl(Of NumericUpDown)(frm, "TxtAnyoFinal").Value = anioFinal
-        Ctl(Of Button)(frm, "BtnConsultar").PerformClick()
+        Dim mensaje = Pulsar(Ctl(Of Button)(frm, "BtnConsultar"), Function() True)
+        Assert.True(mensaje Is Nothing, mensaje)
     End Sub
 
     ' Controls of a form and of its children, depth first.
@@ -110,10 +111,9 @@ Public Class BusquedaFacturasTDCTests
         Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal AndAlso Not f.InvokeRequired AndAlso TypeOf f IsNot BusquedaFacturasTDC)
     End Function
 
-    ' Clicks Buscar Facturas and pumps the screen's messages until the search says "Listo"; an
-    ' error box it shows fails the test.
-    Private Shared Sub Buscar(frm As BusquedaFacturasTDC)
-        Dim boton = Ctl(Of Button)(frm, "BtnBuscarFacturas")
+    ' Clicks the button and pumps the screen's messages until hecho() holds or a message box opens;
+    ' closes that box and gives back its text and title (Nothing when none opened).
+    Private Shared Function Pulsar(boton As Button, hecho As Func(Of Boolean)) As String
         Dim mensaje As String = Nothing
         Using reloj As New System.Windows.Forms.Timer With {.Interval = 200}
             AddHandler reloj.Tick, Sub()
@@ -125,13 +125,21 @@ Public Class BusquedaFacturasTDCTests
             reloj.Start()
             boton.PerformClick()
             Dim limite = Date.Now.AddMinutes(2)
-            Do Until Ctl(Of ToolStripStatusLabel)(frm, "LblStatus").Text = "Listo" AndAlso boton.Enabled
-                Assert.True(mensaje Is Nothing, mensaje)
+            Do Until mensaje IsNot Nothing OrElse hecho()
                 Assert.True(Date.Now < limite, "La búsqueda no terminó")
                 Application.DoEvents()
                 Thread.Sleep(10)
             Loop
         End Using
+        Return mensaje
+    End Function
+
+    ' Clicks Buscar Facturas and waits until the search says "Listo"; an error box it shows fails
+    ' the test.
+    Private Shared Sub Buscar(frm As BusquedaFacturasTDC)
+        Dim boton = Ctl(Of Button)(frm, "BtnBuscarFacturas")
+        Dim mensaje = Pulsar(boton, Function() Ctl(Of ToolStripStatusLabel)(frm, "LblStatus").Text = "Listo" AndAlso boton.Enabled)
+        Assert.True(mensaje Is Nothing, mensaje)
     End Sub
 
     Private Shared Function Filas(frm As BusquedaFacturasTDC) As List(Of DataRow)
@@ -196,6 +204,23 @@ Public Class BusquedaFacturasTDCTests
             Assert.Equal(30, columnas.Count)
             Assert.Equal(Enumerable.Range(0, 30), columnas.Select(Function(c) vista.Columns(c).VisibleIndex))
             Assert.True(Ctl(Of Button)(frm, "BtnBuscarFacturas").Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Consultar_SinMesMuestraElErrorYDejaLaPantallaLista()
+        Dim esc = NuevoEscenario()
+        Dim payId = NuevoPayId(esc.CatId, esc, "PESOS", 1, 1)
+        Dim enero = NuevoCargo(payId, esc.Anio & "01", -100, "ENERO")
+
+        Using frm = Abrir(esc)
+            Ctl(Of ComboBox)(frm, "CmbPeriodoFinal").SelectedItem = "ENERO"
+            Dim boton = Ctl(Of Button)(frm, "BtnConsultar")
+            Assert.Contains("Error al buscar facturas", Pulsar(boton, Function() True))
+            Assert.True(boton.Enabled AndAlso Ctl(Of Button)(frm, "BtnBuscarFacturas").Enabled AndAlso Ctl(Of Button)(frm, "BtnExportar").Enabled)
+
+            Consultar(frm, "ENERO", esc.Anio, "ENERO", esc.Anio)
+            Assert.Contains(enero, Filas(frm).Select(Function(r) CLng(r("ID_PAGO"))))
         End Using
     End Sub
 
