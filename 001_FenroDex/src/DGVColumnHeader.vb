@@ -8,6 +8,7 @@ Public Class DGVColumnHeader
     Private _checkBoxLocation As Point
     Private _checkBoxSize As Size
     Private _checked As Boolean
+    Private WithEvents _grid As DataGridView
 
     Protected Overrides Sub Paint(graphics As Graphics, clipBounds As Rectangle, cellBounds As Rectangle, rowIndex As Integer, dataGridViewElementState As DataGridViewElementStates, value As Object, formattedValue As Object, errorText As String, cellStyle As DataGridViewCellStyle, advancedBorderStyle As DataGridViewAdvancedBorderStyle, paintParts As DataGridViewPaintParts)
         MyBase.Paint(graphics, clipBounds, cellBounds, rowIndex, dataGridViewElementState, value, formattedValue, errorText, cellStyle, advancedBorderStyle, paintParts)
@@ -16,7 +17,15 @@ Public Class DGVColumnHeader
         ControlPaint.DrawCheckBox(graphics, New Rectangle(_checkBoxLocation, _checkBoxSize), If(_checked, ButtonState.Checked, ButtonState.Normal))
     End Sub
 
-    Protected Overrides Sub OnMouseClick(e As DataGridViewCellMouseEventArgs)
+    Protected Overrides Sub OnDataGridViewChanged()
+        MyBase.OnDataGridViewChanged()
+        _grid = Me.DataGridView
+    End Sub
+
+    ' The grid raises ColumnHeaderMouseClick for every header click; Mono never calls a header cell's
+    ' own OnMouseClick.
+    Private Sub Grid_ColumnHeaderMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles _grid.ColumnHeaderMouseClick
+        If e.ColumnIndex <> Me.ColumnIndex Then Return
         ' e.Location is relative to the cell, so the box is compared with the cell's origin.
         Dim celda As Rectangle = Me.DataGridView.GetCellDisplayRectangle(e.ColumnIndex, -1, False)
         Dim caja As New Rectangle(_checkBoxLocation.X - celda.X, _checkBoxLocation.Y - celda.Y, _checkBoxSize.Width, _checkBoxSize.Height)
@@ -28,7 +37,6 @@ Public Class DGVColumnHeader
             Next
             Me.DataGridView.InvalidateCell(Me)
         End If
-        MyBase.OnMouseClick(e)
     End Sub
 
 End Class

@@ -271,6 +271,25 @@ Public Class FacturasSATTests
     End Sub
 
     <Fact>
+    Sub LaCasillaDelEncabezadoMarcaYDesmarcaTodasLasFilas()
+        Facturas()
+        Abrir(5)
+        Buscar("ch_rfc", "R1" & u)
+        Dim grid = C(Of DataGridView)("DataGridView1")
+        Dim columna = C(Of DGVColumnHeader)("dgvColumnHeader").ColumnIndex
+        grid.Refresh()
+        ' A click on the middle of the header cell, where its check box is drawn, as the grid gets it.
+        Dim clic = Sub()
+                       Dim celda = grid.GetCellDisplayRectangle(columna, -1, False)
+                       GetType(DataGridView).GetMethod("OnMouseClick", Bf).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, celda.X + celda.Width \ 2, celda.Y + celda.Height \ 2, 0)})
+                   End Sub
+        clic()
+        Assert.Equal({True, True}, Filas().Select(Function(r) r.Cells(columna).Value))
+        clic()
+        Assert.Equal({False, False}, Filas().Select(Function(r) r.Cells(columna).Value))
+    End Sub
+
+    <Fact>
     Sub AsociarAsientoRelacionadoLoPoneEnLasFilasYEnSuGasto()
         Dim asiento = New Random().Next(100000000, 999999999)
         Sql("conexionn", "INSERT INTO REPORTES_REPOSICIONES (ASIENTO, LINEA_CONTABLE, IdUsuario) VALUES (@p0, 1, 0), (@p0, 2, 0)", asiento)
