@@ -122,18 +122,25 @@ Partial Public Class TransferenciaPagosForm
             Using ctx As New TPRep
                 For n As Integer = 0 To llenas.Count - 1
                     Dim fila = llenas(n)
-                    Dim registro = ctx.TRANSFERENCIAPAGOS.Find(Convert.ToInt32(fila("id_trans")))
                     Me.Invoke(Sub() fila("status") = "PROCESADO")
-                    For c As Integer = 0 To CamposRecuperados.GetLength(0) - 1
-                        AsignarValor(registro, CamposRecuperados(c, 1), fila(CamposRecuperados(c, 0)))
-                    Next
-                    ctx.SaveChanges()
+                    GuardarCamposRecuperados(ctx, fila)
                     RaiseEvent OnRowProcesada(Me, New RowProcesadaEventArgs With {.RowCounter = n + 1})
                 Next
             End Using
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Stores the grid columns the recovery steps fill in the row's TRANSFERENCIAPAGOS record.
+    ''' </summary>
+    Private Shared Sub GuardarCamposRecuperados(ctx As TPRep, fila As DataRow)
+        Dim registro = ctx.TRANSFERENCIAPAGOS.Find(Convert.ToInt32(fila("id_trans")))
+        For c As Integer = 0 To CamposRecuperados.GetLength(0) - 1
+            AsignarValor(registro, CamposRecuperados(c, 1), fila(CamposRecuperados(c, 0)))
+        Next
+        ctx.SaveChanges()
     End Sub
 
     ''' <summary>
@@ -282,7 +289,7 @@ Partial Public Class TransferenciaPagosForm
     End Sub
 
     ''' <summary>
-    ''' Marks the rows of the selected payment's asiento with the given related invoices.
+    ''' Marks the rows of the selected payment's asiento with the given related invoices and stores them.
     ''' </summary>
     Private Async Function RelacionarFacturas(folios As String) As Task
         Dim fila As DataRow = GridView1.GetFocusedDataRow()
@@ -302,12 +309,18 @@ Partial Public Class TransferenciaPagosForm
         _forma = forma
         If Integer.TryParse(forma.Trim.TrimStart("0"c), clave) AndAlso Constants.FormasDePago.ContainsKey(clave) Then _forma = Constants.FormasDePago(clave)
 
-        GridView1.ActiveFilterString = "[asiento] = '" & Convert.ToString(fila("asiento")).Replace("'", "''") & "'"
+        Dim asiento As String = Convert.ToString(fila("asiento"))
+        GridView1.ActiveFilterString = "[asiento] = '" & asiento.Replace("'", "''") & "'"
         Try
             Await BuscarAsientosRelacionados(DataGridView1)
         Finally
             GridView1.ClearColumnsFilter()
         End Try
+        Using ctx As New TPRep
+            For Each pase In CType(DataGridView1.DataSource, DataTable).AsEnumerable().Where(Function(x) Convert.ToString(x("asiento")) = asiento)
+                GuardarCamposRecuperados(ctx, pase)
+            Next
+        End Using
     End Function
 
 End Class

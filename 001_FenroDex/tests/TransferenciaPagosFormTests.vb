@@ -235,9 +235,9 @@ Public Class TransferenciaPagosFormTests
     <Fact>
     Sub MenuDeFilaRegistraLaCancelacionYRelacionaFacturasDelAsiento()
         Dim a1 = Asiento(), a2 = Asiento()
-        Pago(a1, -10D, "X", "PAGO")
-        Pago(a1, -15D, "X", "PAGO 2")
-        Pago(a2, -20D, "X", "OTRO")
+        Dim p1 = Pago(a1, -10D, "X", "PAGO")
+        Dim p2 = Pago(a1, -15D, "X", "PAGO 2")
+        Dim p3 = Pago(a2, -20D, "X", "OTRO")
         Dim folio = Factura(Rfc(), dia, 25D)
         Consultar()
         forma.GridView1.FocusedRowHandle = 0
@@ -251,6 +251,9 @@ Public Class TransferenciaPagosFormTests
         Assert.Equal({"PROCESADO", "*" & folio, "TRANSFERENCIA ELECTRÓNICA DE FONDOS", "PUE"}, {Fila(a1)("status"), Fila(a1)("UUID_Factura"), Fila(a1)("forma_de_pago"), Fila(a1)("metodo_pago")})
         Assert.Equal(3, forma.GridView1.RowCount)
         Assert.Equal("NO PROCESADO", Fila(a2)("status"))
+        ' Stored, so a new Consultar shows them the same.
+        Assert.All({p1, p2}.Select(AddressOf Registro), Sub(r) Assert.Equal({"PROCESADO", "*" & folio, "HERRAMIENTA"}, {r.status, r.FOLIOFISCAL, r.recuperacion_final}))
+        Assert.Equal({"NO PROCESADO", Nothing}, {Registro(p3).status, Registro(p3).FOLIOFISCAL})
     End Sub
 
     <Fact>
