@@ -362,7 +362,8 @@ Partial Public Class BusquedaFacturasTDC
                                                 importeTDC = itemTDC("IMPORTE").ToString()
                                             End If
 
-                                            Dim importeTDCDecimal As Decimal = Decimal.Parse(importeTDC)
+                                            Dim importeTDCDecimal As Decimal = 0
+                                            Decimal.TryParse(importeTDC, importeTDCDecimal)
 
                                             'Se necesita información de TDC como los folios al asiento
                                             'Para ahi mismo buscar el folio en la base de folios
@@ -392,7 +393,7 @@ Partial Public Class BusquedaFacturasTDC
 
                                                 Continue For
                                             Else
-                                                Dim importeRecuperar As Decimal = Math.Abs(Decimal.Parse(importeTDC))
+                                                Dim importeRecuperar As Decimal = Math.Abs(importeTDCDecimal)
                                                 'Se buscan los filtros de las tolerancias en la tabla 
                                                 'Buscamos en los totales de FACTURAS por RFC
                                                 Dim textoItem As String = String.Empty
@@ -477,6 +478,12 @@ Partial Public Class BusquedaFacturasTDC
                                                         End If
                                                     Else
                                                         MessageBox.Show("No se tiene ninguna columna que coincida con la categoria seleccionada.", "No se ha encontrado columna coincidente para la búsqueda.", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                                        ' The search ends here: the progress bar goes away and the caller enables the buttons.
+                                                        If InvokeRequired Then
+                                                            Invoke(Sub() PbarCurrentRow.Visible = False)
+                                                        Else
+                                                            PbarCurrentRow.Visible = False
+                                                        End If
                                                         Return
                                                     End If
                                                 Else

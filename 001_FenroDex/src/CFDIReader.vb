@@ -154,15 +154,16 @@ Public Class CFDIReader
             Dim data As Byte() = System.Convert.FromBase64String(textoXML)
             Dim decodedString As String = System.Text.Encoding.UTF8.GetString(data)
             ' HtmlDecode turns entity-escaped markup such as "&lt;cfdi:Comprobante" back into real
-            ' tags before parsing.
-            cadena = HttpUtility.HtmlDecode(decodedString)
+            ' tags before parsing. Text that already holds tags is left as it is, so escaped values
+            ' such as "&amp;" stay escaped.
+            cadena = If(decodedString.Contains("<"), decodedString, HttpUtility.HtmlDecode(decodedString))
             ' Cutting from the first "<" drops anything before the markup, such as a byte order
             ' mark or leading text. With no "<" in the text, IndexOf returns -1 and Substring
             ' throws ArgumentOutOfRangeException.
             newtexto = cadena.Substring(cadena.IndexOf("<"))
         Else
             ' The same decoding and cut as the Base64 branch, applied to the text as given.
-            cadena = HttpUtility.HtmlDecode(textoXML)
+            cadena = If(textoXML.Contains("<"), textoXML, HttpUtility.HtmlDecode(textoXML))
             newtexto = cadena.Substring(cadena.IndexOf("<"))
         End If
 
@@ -570,7 +571,7 @@ Public Class CFDIReader
                                 ' TotalImpuestosRetenidos has been read earlier in the document.
                                 ' Both the name form and the numeric code of the tax are accepted.
                                 If (Me.primervalor = "IVA" Or Me.primervalor = "002") And Me.segundovalor <> "" And Me.tecervalor = "" And Me.totalImpuestosRetenidos <> "" Then
-                                    Me.retenciones_IVA += Me.segundovalor
+                                    Me.retenciones_IVA = CDec(If(Me.retenciones_IVA, "0")) + CDec(Me.segundovalor)
                                     ' Clearing the pair stops the same Importe from being added
                                     ' again as the remaining attributes of this element are
                                     ' visited.
@@ -578,7 +579,7 @@ Public Class CFDIReader
                                     Me.segundovalor = ""
                                 End If
                                 If (Me.primervalor = "ISR" Or Me.primervalor = "001") And Me.segundovalor <> "" And Me.tecervalor = "" And Me.totalImpuestosRetenidos <> "" Then
-                                    Me.retenciones_ISR += Me.segundovalor
+                                    Me.retenciones_ISR = CDec(If(Me.retenciones_ISR, "0")) + CDec(Me.segundovalor)
                                     Me.primervalor = ""
                                     Me.segundovalor = ""
                                 End If
@@ -590,21 +591,19 @@ Public Class CFDIReader
                             While reader.MoveToNextAttribute()
 
                                 If reader.Name.ToLower.Equals("importe") Then
-                                    ' traslado_importe_IVA takes every Importe, so after reading
-                                    ' it holds the Importe of the last Traslado read, whatever its
-                                    ' tax or rate. traslado_impuesto and tralado_tasa likewise
-                                    ' keep the last element's values.
+                                    ' traslado_importe, traslado_impuesto and tralado_tasa keep
+                                    ' the last element's values. traslado_importe_IVA takes only
+                                    ' the Importe of an IVA Traslado at 16%.
                                     Me.traslado_importe = reader.Value
-                                    Me.traslado_importe_IVA = reader.Value
                                 End If
                                 If reader.Name.ToLower.Equals("impuesto") Then
                                     Me.traslado_impuesto = reader.Value
                                 End If
 
-                                If reader.Name.ToLower.Equals("tasa") Then
+                                If reader.Name.ToLower.Equals("tasa") Or reader.Name.ToLower.Equals("tasaocuota") Then
                                     Me.tralado_tasa = reader.Value
                                 End If
-                                If (Me.traslado_impuesto = "IVA" Or Me.traslado_impuesto = "002") And Me.tralado_tasa = "16.00" And Me.traslado_importe <> "" Then
+                                If (Me.traslado_impuesto = "IVA" Or Me.traslado_impuesto = "002") And (Me.tralado_tasa = "16.00" Or Me.tralado_tasa = "0.160000") And Me.traslado_importe <> "" Then
                                     Me.traslado_importe_IVA = Me.traslado_importe
                                 End If
 
@@ -630,10 +629,9 @@ Public Class CFDIReader
                             End While
                         End If
                     End If
-                    ' The first name is compared exactly as written, and only the second is
-                    ' lowercased first. traslado_importe_ish ends with the Importe of the last
-                    ' local retention or transfer read.
-                    If reader.Name = "implocal:retencioneslocales" Or reader.Name.ToLower.Equals("implocal:trasladoslocales") Then
+                    ' traslado_importe_ish ends with the Importe of the last local retention or
+                    ' transfer read.
+                    If reader.Name.ToLower.Equals("implocal:retencioneslocales") Or reader.Name.ToLower.Equals("implocal:trasladoslocales") Then
                         If reader.HasAttributes Then
                             While reader.MoveToNextAttribute()
 

@@ -146,9 +146,10 @@ Module PrintPDFService
     ''' </summary>
     Function PrintCFDIPDF(comprobante As Mictlanix.CFDv33.Comprobante) As Byte()
         Dim timbre As New Mictlanix.CFDv33.TimbreFiscalDigital
-        ' A CFDI without complements has no stamp. These placeholder values let the stamp fields,
-        ' the UUID cell and the QR query still be filled. The UUID becomes the all-zero GUID.
-        If Not comprobante.Complemento.Count > 0 Then
+        ' A CFDI without a TimbreFiscalDigital complement has no stamp. These placeholder values
+        ' let the stamp fields, the UUID cell and the QR query still be filled. The UUID becomes
+        ' the all-zero GUID.
+        If Not comprobante.Complemento.Any(Function(c) c.GetType() = GetType(Mictlanix.CFDv33.TimbreFiscalDigital)) Then
             timbre.FechaTimbrado = Date.Now
             timbre.Leyenda = "Comprobante no timbrado"
             timbre.NoCertificadoSAT = "00000000000000000000"
@@ -159,8 +160,7 @@ Module PrintPDFService
 
         Else
             ' Only an exact TimbreFiscalDigital type matches; subclasses are skipped. If several
-            ' are present, the last one wins. If none matches, timbre keeps the freshly
-            ' constructed object from above.
+            ' are present, the last one wins.
             For Each row In comprobante.Complemento
                 If row.GetType() = GetType(Mictlanix.CFDv33.TimbreFiscalDigital) Then
                     timbre = row
@@ -458,6 +458,7 @@ Module PrintPDFService
         Dim cadena = "https://verificacfdi.facturaelectronica.sat.gob.mx/default.aspx?re=" & comprobante.Emisor.Rfc & "&rr=" & comprobante.Receptor.Rfc & "&tt=" & comprobante.Total.ToString & "&id=" & UUID & "&fe=" & comprobante.Sello.Substring(Math.Max(0, comprobante.Sello.Length - 8))
         Dim bmp = GenerarQRCode(cadena)
         Dim qrcell = createImageCell(ImageToByte(bmp))
+        bmp.Dispose()
         pdftimbreQRTB.AddCell(qrcell)
 
         pdftimbreTB.AddCell(createTableCell(pdftimbreQRTB, 1, 1).SetHorizontalAlignment(iText.Layout.Properties.HorizontalAlignment.CENTER).SetVerticalAlignment(iText.Layout.Properties.VerticalAlignment.MIDDLE))

@@ -92,7 +92,7 @@ Partial Public Class TransferenciaPagosForm
         ws_grafica.Cell("C3").Value = ("ENCONTRADO2")
         ws_grafica.Cell("D1").Value = ("status_xml")
         ws_grafica.Cell("D3").Value = ("PENDIENTES")
-        ws_grafica.Cell("E1").Value = ("Total Herramienta")
+        ws_grafica.Cell("E2").Value = ("Total Herramienta")
         ws_grafica.Cell("F2").Value = ("Manual")
         ws_grafica.Cell("F3").Value = ("ENCONTRADO2")
         ws_grafica.Cell("G3").Value = ("PENDIENTES")

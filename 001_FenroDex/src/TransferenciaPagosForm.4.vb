@@ -130,10 +130,10 @@ Partial Public Class TransferenciaPagosForm
 
                     If InvokeRequired Then
                         Invoke(Sub()
-                                   ImporteDecEnc = Convert.ToDecimal(row("importe"))
+                                   ImporteDecEnc = importeDec
                                End Sub)
                     Else
-                        ImporteDecEnc = Convert.ToDecimal(row("importe"))
+                        ImporteDecEnc = importeDec
                     End If
 
                     If InvokeRequired Then
@@ -156,11 +156,10 @@ Partial Public Class TransferenciaPagosForm
                         Dim fechaMaxGE As DateTime = DiaFechaEnc.AddDays(ToleranciaGEDiasBusqueda)
                         Dim fechaMinGE As DateTime = DiaFechaEnc.AddDays(-1 * ToleranciaGEDiasBusqueda)
 
-                        ' Group 0 is the whole match, including any spaces or hyphens. The
-                        ' equality against em_rfc therefore holds only when the concept writes the
-                        ' RFC as it is stored.
+                        ' The four groups leave out any spaces or hyphens, so the RFC compares with
+                        ' em_rfc as it is stored.
                         Dim ConceptoRFCGEMatch As Match = Regex.Match(Concepto, Patron)
-                        Dim ConceptoRFCGE As String = ConceptoRFCGEMatch.Groups(0).Value 'RFC completo
+                        Dim ConceptoRFCGE As String = ConceptoRFCGEMatch.Groups(1).Value & ConceptoRFCGEMatch.Groups(2).Value & ConceptoRFCGEMatch.Groups(3).Value & ConceptoRFCGEMatch.Groups(4).Value 'RFC completo
 
                         If ConceptoRFCGEMatch.Success Then
                             ' Cancelled invoices are excluded. ToList loads the candidates so the
@@ -354,7 +353,7 @@ Partial Public Class TransferenciaPagosForm
 
                         ''-----Aqui hay que buscar el importe en las posiciones de retencion, y mas arriba en donde se encuentran las percepciones
                         Dim match3 = Regex.Match(Concepto, Patron)
-                        Dim RFC As String = match3.Groups(0).Value 'RFC completo
+                        Dim RFC As String = match3.Groups(1).Value & match3.Groups(2).Value & match3.Groups(3).Value & match3.Groups(4).Value 'RFC completo
                         If match3.Success Then
                             ' Same inclusive window logic as GE, using the OC day tolerance.
                             Dim fechaMaxOC As DateTime = DiaFechaEnc.AddDays(ToleranciaOCDiasBusqueda)

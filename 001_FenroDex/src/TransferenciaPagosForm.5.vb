@@ -29,29 +29,32 @@ Partial Public Class TransferenciaPagosForm
     Private Async Function BuscarAsientosRelacionados(DgvDatos As GridControl) As Task
         Await Task.Run(
         Sub()
-            Dim vista = CType(DgvDatos.MainView, GridView)
-            ' Only rows passing the view's filter drive the search; matches come from the whole
-            ' DataTable, hidden rows included.
-            For h = 0 To vista.DataRowCount() - 1
-                Dim fila As DataRow = vista.GetDataRow(h)
-                ' DBNull converts to an empty string, so rows lacking a posting all match each
-                ' other.
-                Dim factura = Convert.ToString(fila("asiento"))
-                Dim concepto = Convert.ToString(fila("concepto"))
-                Dim importe = Convert.ToString(fila("importe"))
-                Dim pases = CType(DgvDatos.DataSource, DataTable).AsEnumerable().Where(Function(x As DataRow) Convert.ToString(x("asiento")) = factura)
-                For Each pase As DataRow In pases
-                    ' Repeated postings rewrite identical values, so row order has no effect.
-                    pase("status") = "PROCESADO"
-                    pase("status_xml") = "ENCONTRADO2"
-                    pase("metodo_pago") = _metodo
-                    pase("forma_de_pago") = _forma.ToUpper()
-                    pase("cantidad_de_facturas") = _facturas.Count()
-                    pase("UUID_Factura") = "*" + _facturaRelacion
-                    pase("recuperado_por") = "herramienta1@correo.example"
-                    pase("recuperacion_final") = "HERRAMIENTA"
+            ' The grid and its bound DataTable belong to the UI thread, so the work runs there.
+            Invoke(
+            Sub()
+                Dim vista = CType(DgvDatos.MainView, GridView)
+                ' Only rows passing the view's filter drive the search; matches come from the whole
+                ' DataTable, hidden rows included.
+                For h = 0 To vista.DataRowCount() - 1
+                    Dim fila As DataRow = vista.GetDataRow(h)
+                    ' DBNull converts to an empty string; a row lacking a posting matches only itself.
+                    Dim factura = Convert.ToString(fila("asiento"))
+                    Dim concepto = Convert.ToString(fila("concepto"))
+                    Dim importe = Convert.ToString(fila("importe"))
+                    Dim pases = CType(DgvDatos.DataSource, DataTable).AsEnumerable().Where(Function(x As DataRow) x Is fila OrElse (factura <> "" AndAlso Convert.ToString(x("asiento")) = factura))
+                    For Each pase As DataRow In pases
+                        ' Repeated postings rewrite identical values, so row order has no effect.
+                        pase("status") = "PROCESADO"
+                        pase("status_xml") = "ENCONTRADO2"
+                        pase("metodo_pago") = _metodo
+                        pase("forma_de_pago") = _forma.ToUpper()
+                        pase("cantidad_de_facturas") = _facturas.Count()
+                        pase("UUID_Factura") = "*" + _facturaRelacion
+                        pase("recuperado_por") = "herramienta1@correo.example"
+                        pase("recuperacion_final") = "HERRAMIENTA"
+                    Next
                 Next
-            Next
+            End Sub)
         End Sub)
     End Function
 End Class

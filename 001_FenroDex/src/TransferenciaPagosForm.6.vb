@@ -75,17 +75,15 @@ Partial Public Class TransferenciaPagosForm
                 End If
                 status_base = Convert.ToString(l("status"))
                 unk1_base = Convert.ToString(l("unk1"))
-                ' Only rows with a zero or negative amount and no cancellation, rejection or
-                ' reclassification reference in the concept are matched. All other rows pass
-                ' through unchanged.
-                If Not result.Success And importe_base_de <= 0 Then
+                ' Only rows with a numeric asiento, a zero or negative amount and no cancellation,
+                ' rejection or reclassification reference in the concept are matched. All other rows
+                ' pass through unchanged.
+                If Not result.Success And importe_base_de <= 0 And IsNumeric(asiento_base) Then
                     ' An expense matches by exact numeric asiento, or when asientorelacionado
                     ' contains the entry as a substring, so entry "123" also matches a related
                     ' value of "41234". Users containing "herramienta" or "fondofijo" in any case,
-                    ' empty or missing folios, and status "CANCELADA" are excluded. CDbl needs a
-                    ' numeric asiento; an empty or non-numeric cell fails with
-                    ' InvalidCastException when the query runs. Ordering by id_gast makes the
-                    ' lowest id win in the multi-candidate loop.
+                    ' empty or missing folios, and status "CANCELADA" are excluded. Ordering by
+                    ' id_gast makes the lowest id win in the multi-candidate loop.
                     Dim consulta_gastos = (From c In gRep.gastos Where (c.asiento = CDbl(asiento_base) Or c.asientorelacionado.Contains(asiento_base)) _
                                  And c.usuario.ToLower.Contains("herramienta") = False _
                                  And c.usuario.ToLower.Contains("fondofijo") = False _
@@ -111,7 +109,7 @@ Partial Public Class TransferenciaPagosForm
                             ' ListaFoliosFiscalesFacturas must only ever receive upper-case
                             ' values.
                             If Not context.TRANSFERENCIAPAGOS.Any(Function(x) x.FOLIOFISCAL.ToUpper = gasto.folio_fiscal.ToUpper) And Not Me.ListaFoliosFiscalesFacturas.Contains(gasto.folio_fiscal.ToUpper) Then
-                                Dim asiento_numero_temp = Integer.Parse(CStr(gasto.asiento.Value))
+                                Dim asiento_numero_temp = Integer.Parse(CStr(gasto.asiento.GetValueOrDefault))
                                 ' pos depends only on the row's asiento, not on the invoice. The
                                 ' first stored transfer record that is not a cancellation,
                                 ' rejection or reclassification supplies the unk1 value copied
@@ -317,7 +315,7 @@ Partial Public Class TransferenciaPagosForm
                             Dim gastosX As gastos = listadeGastos.FirstOrDefault
                             If gastosX IsNot Nothing Then
                                 If Not context.TRANSFERENCIAPAGOS.Any(Function(x) x.FOLIOFISCAL.ToUpper = gastosX.folio_fiscal.ToUpper) And Not Me.ListaFoliosFiscalesFacturas.Contains(gastosX.folio_fiscal.ToUpper) Then
-                                    Dim asiento_numero_temp = Integer.Parse(CStr(gastosX.asiento.Value))
+                                    Dim asiento_numero_temp = Integer.Parse(CStr(gastosX.asiento.GetValueOrDefault))
                                     ' This query has no Order By, so which stored record counts as
                                     ' first depends on the order the database returns. The
                                     ' single-match branch orders by id_trans.

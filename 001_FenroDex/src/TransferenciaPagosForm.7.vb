@@ -104,10 +104,10 @@ Partial Public Class TransferenciaPagosForm
 
 
                                    Else
-                                       For Each transito As pagoaAasientocontable In _listaAsientos
+                                       For Each transito As pagoaAasientocontable In _listaAsientos.Where(Function(t) t.ID_CONTABILIDAD = Asiento)
 
-                                           ' Only the first entry gathered across all rows is
-                                           ' tested here, because of the Exit For.
+                                           ' Only the row's own first entry is tested here,
+                                           ' because of the Exit For.
                                            If (transito.archivo = "COJ" Or transito.referencia = "1216" Or transito.facturaUUID IsNot Nothing) Then
                                                asientos.Add( _
                                             New JContainer(Of String, String, String)(Asiento, concepto, ImporteC))

@@ -62,7 +62,7 @@ Partial Public Class TransferenciaPagosForm
     ''' </summary>
     Private Async Function ConsultarPagos(fechaInicial As Date, fechaFinal As Date) As Task
         Dim marcados = CheckedComboBoxEdit1.Properties.GetItems.GetCheckedValues.Cast(Of Object).Select(Function(x) "'" & Convert.ToString(x).Replace("'", "''") & "'").ToList()
-        ' ObtenerPagos tells "no PayIds" by the String.Empty instance itself.
+        ' ObtenerPagos takes an empty string as "no PayIds".
         Dim payIds As String = If(marcados.Count = 0, String.Empty, String.Join(",", marcados))
         Dim tabla As DataTable = Await TPagosDAO.ObtenerPagos(fechaInicial, fechaFinal, payIds, "todos", UsuarioGrupo.IdGrupo)
 

@@ -360,7 +360,7 @@ Module TranslateCFDICatalogsToLegible
 
             Return "Euros"
 
-        ElseIf Moneda.ToLower() = "brl" Then
+        ElseIf Moneda.ToLower() = "gbp" Then
 
             Return "Libra Esterina"
 

@@ -86,7 +86,7 @@ Module Utils
     Public Function SolicitudDePagosToDataTable(ByVal excelDocumentPath As String) As DataTable
         Dim dtResult As New DataTable()
         Dim errores As String = ""
-        Dim rowStart As Integer = 1
+        Dim rowStart As Integer = 2 ' with no "folio" row, row 1 is the header
         Try
             Using stream = File.OpenRead(excelDocumentPath)
                 Using reader As New ExcelPackage(stream)

@@ -291,122 +291,127 @@ Partial Public Class db_facturas_SAT
             Dim _formFechasEditar As New WaitDialog("Obteniendo datos del servidor, espere por favor...")
             Dim taskFechasEditar As Task(Of DialogResult) = _formFechasEditar.ShowDialogAsync()
 
-            Dim DTResultOperation As Task(Of DataTable) = Nothing
+            ' The wait window closes however the search ends, and an error is shown to the user.
+            Try
+                Dim DTResultOperation As Task(Of DataTable) = Nothing
 
-            If Not chBusqFactFondoFijo.Checked Then
+                If Not chBusqFactFondoFijo.Checked Then
 
-                DTResultOperation = ObtenerFacturasAsync()
+                    DTResultOperation = ObtenerFacturasAsync()
 
-            Else
+                Else
 
-                DTResultOperation = ObtenerFacturasFondoFijoAsync()
+                    DTResultOperation = ObtenerFacturasFondoFijoAsync()
 
-            End If
+                End If
 
-            DTResult = Await DTResultOperation
+                DTResult = Await DTResultOperation
 
-            If Me.chBusqFactFondoFijo.Checked And Not Me.ch_rfc.Checked And Not Me.ch_importe.Checked And Not Me.ch_nombre.Checked And Not ch_lista_rfc.Checked And Not Me.chFolioFiscal.Checked Then
-                DTResult.Columns.Add("ASIENTO_REL", GetType(Integer))
-            End If
+                If Me.chBusqFactFondoFijo.Checked And Not Me.ch_rfc.Checked And Not Me.ch_importe.Checked And Not Me.ch_nombre.Checked And Not ch_lista_rfc.Checked And Not Me.chFolioFiscal.Checked Then
+                    DTResult.Columns.Add("ASIENTO_REL", GetType(Integer))
+                End If
 
-            If Me.chBusqFactFondoFijo.Checked And Not Me.ch_rfc.Checked And Not Me.ch_importe.Checked And Not Me.ch_nombre.Checked And Not ch_lista_rfc.Checked And Not Me.chFolioFiscal.Checked Then
+                If Me.chBusqFactFondoFijo.Checked And Not Me.ch_rfc.Checked And Not Me.ch_importe.Checked And Not Me.ch_nombre.Checked And Not ch_lista_rfc.Checked And Not Me.chFolioFiscal.Checked Then
 
-                For Each o As Object In DTResult.Rows
+                    For Each o As Object In DTResult.Rows
 
-                    Dim asiento As Integer = Integer.Parse(Convert.ToString(o("ASIENTO")))
-                    Dim lineacontable As Integer = Integer.Parse(Convert.ToString(o("LINEA_CONTABLE")))
+                        Dim asiento As Integer = Integer.Parse(Convert.ToString(o("ASIENTO")))
+                        Dim lineacontable As Integer = Integer.Parse(Convert.ToString(o("LINEA_CONTABLE")))
 
-                    Dim gasto As gastos = gastosRepository.gastos.FirstOrDefault(Function(x) x.asiento = asiento And x.lineacontable = lineacontable.ToString())
+                        Dim gasto As gastos = gastosRepository.gastos.FirstOrDefault(Function(x) x.asiento = asiento And x.lineacontable = lineacontable.ToString())
 
-                    If gasto IsNot Nothing Then
+                        If gasto IsNot Nothing Then
 
-                        'Añadir Asiento Relacionado
-                        o("ASIENTO_REL") = If(gasto.asientorelacionado <> vbNullString, gasto.asientorelacionado, DBNull.Value)
+                            'Añadir Asiento Relacionado
+                            o("ASIENTO_REL") = If(gasto.asientorelacionado <> vbNullString, gasto.asientorelacionado, DBNull.Value)
 
-                    End If
+                        End If
 
-                Next
+                    Next
 
-            End If
+                End If
 
-            DataGridView1.Columns.Clear()
-            DataGridView1.Rows.Clear()
+                DataGridView1.Columns.Clear()
+                DataGridView1.Rows.Clear()
 
-            Me.DataGridView1.RowHeadersWidthSizeMode = DataGridViewRowHeadersWidthSizeMode.EnableResizing
-            DataGridView1.RowHeadersVisible = False
-            DataGridView1.DataSource = DTResult
-            DataGridView1.RowHeadersVisible = True
+                Me.DataGridView1.RowHeadersWidthSizeMode = DataGridViewRowHeadersWidthSizeMode.EnableResizing
+                DataGridView1.RowHeadersVisible = False
+                DataGridView1.DataSource = DTResult
+                DataGridView1.RowHeadersVisible = True
 
-            If DataGridView1.Columns.Cast(Of DataGridViewTextBoxColumn)().Any(Function(x) x.Name = "TIPO_CAMBIO") Then
-                DataGridView1.Columns("TIPO_CAMBIO").DefaultCellStyle.Format = "n6"
-            End If
+                If DataGridView1.Columns.Cast(Of DataGridViewTextBoxColumn)().Any(Function(x) x.Name = "tipo_cambio") Then
+                    DataGridView1.Columns("tipo_cambio").DefaultCellStyle.Format = "n6"
+                End If
 
-            If Me.chBusqFactFondoFijo.Checked And DTResult IsNot Nothing Then
-                DataGridView1.Columns("ID_PAGO").DisplayIndex = 0
-                DataGridView1.Columns("ASIENTO").DisplayIndex = 1
-                DataGridView1.Columns("ASIENTO_REL").DisplayIndex = 2
-                DataGridView1.Columns("LINEA_CONTABLE").DisplayIndex = 3
-                DataGridView1.Columns("FECHA_ASIENTO").DisplayIndex = 4
-                DataGridView1.Columns("CAT3").DisplayIndex = 5
-                DataGridView1.Columns("TEXTO").DisplayIndex = 6
-                DataGridView1.Columns("IMPORTE").DisplayIndex = 7
-                DataGridView1.Columns("USUARIO").DisplayIndex = 8
-                DataGridView1.Columns("FOLIO_FISCAL").DisplayIndex = 9
-            End If
+                If Me.chBusqFactFondoFijo.Checked And DTResult IsNot Nothing Then
+                    DataGridView1.Columns("ID_PAGO").DisplayIndex = 0
+                    DataGridView1.Columns("ASIENTO").DisplayIndex = 1
+                    DataGridView1.Columns("ASIENTO_REL").DisplayIndex = 2
+                    DataGridView1.Columns("LINEA_CONTABLE").DisplayIndex = 3
+                    DataGridView1.Columns("FECHA_ASIENTO").DisplayIndex = 4
+                    DataGridView1.Columns("CAT3").DisplayIndex = 5
+                    DataGridView1.Columns("TEXTO").DisplayIndex = 6
+                    DataGridView1.Columns("IMPORTE").DisplayIndex = 7
+                    DataGridView1.Columns("USUARIO").DisplayIndex = 8
+                    DataGridView1.Columns("FOLIO_FISCAL").DisplayIndex = 9
+                End If
 
-            dgvColumnHeader = New DGVColumnHeader
-            Dim cbc As New DataGridViewCheckBoxColumn
-            cbc.DisplayIndex = 0
-            cbc.HeaderCell = dgvColumnHeader
-            DataGridView1.Columns.Add(cbc)
+                dgvColumnHeader = New DGVColumnHeader
+                Dim cbc As New DataGridViewCheckBoxColumn
+                cbc.DisplayIndex = 0
+                cbc.HeaderCell = dgvColumnHeader
+                DataGridView1.Columns.Add(cbc)
 
-            If Me.ch_lista_rfc.Checked = True Then
+                If Me.ch_lista_rfc.Checked = True Then
 
-                DataGridView1.Columns.Item(0).Visible = False
-                DataGridView1.Columns.Item(1).Visible = False
-                DataGridView1.Columns.Item(2).Visible = False
-                DataGridView1.Columns.Item(20).Visible = False
+                    DataGridView1.Columns.Item(0).Visible = False
+                    DataGridView1.Columns.Item(1).Visible = False
+                    DataGridView1.Columns.Item(2).Visible = False
+                    DataGridView1.Columns.Item(20).Visible = False
 
-            End If
+                End If
 
-            If Not chBusqFactFondoFijo.Checked Then
+                If Not chBusqFactFondoFijo.Checked Then
 
-                DataGridView1.Columns(3).Width = 200
-                DataGridView1.Columns(6).Width = 200
-                DataGridView1.Columns(7).Width = 200
-                DataGridView1.Columns(16).Width = 400
-                DataGridView1.Columns(17).Width = 150
+                    DataGridView1.Columns(3).Width = 200
+                    DataGridView1.Columns(6).Width = 200
+                    DataGridView1.Columns(7).Width = 200
+                    DataGridView1.Columns(16).Width = 400
+                    DataGridView1.Columns(17).Width = 150
 
-                DataGridView1.Columns(8).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                DataGridView1.Columns(8).DefaultCellStyle.Format = Format("#,##0.00", "")
-                DataGridView1.Columns(9).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                DataGridView1.Columns(9).DefaultCellStyle.Format = Format("#,##0.00", "")
-                DataGridView1.Columns(10).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                DataGridView1.Columns(10).DefaultCellStyle.Format = Format("#,##0.00", "")
-                DataGridView1.Columns(11).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                DataGridView1.Columns(11).DefaultCellStyle.Format = Format("#,##0.00", "")
-                DataGridView1.Columns(12).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                DataGridView1.Columns(12).DefaultCellStyle.Format = Format("#,##0.00", "")
-                DataGridView1.Columns(13).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                DataGridView1.Columns(13).DefaultCellStyle.Format = Format("#,##0.00", "")
-                DataGridView1.Columns(14).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                DataGridView1.Columns(14).DefaultCellStyle.Format = Format("#,##0.00", "")
-                DataGridView1.Columns(15).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                DataGridView1.Columns(15).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(8).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+                    DataGridView1.Columns(8).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(9).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+                    DataGridView1.Columns(9).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(10).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+                    DataGridView1.Columns(10).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(11).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+                    DataGridView1.Columns(11).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(12).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+                    DataGridView1.Columns(12).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(13).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+                    DataGridView1.Columns(13).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(14).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+                    DataGridView1.Columns(14).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(15).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+                    DataGridView1.Columns(15).DefaultCellStyle.Format = Format("#,##0.00", "")
 
-            End If
+                End If
 
-            If Not ch_lista_rfc.Checked And Not chBusqFactFondoFijo.Checked Then
-                Dim t3 As Boolean = Await ObtenerAsientosYLineas()
-            End If
+                If Not ch_lista_rfc.Checked And Not chBusqFactFondoFijo.Checked Then
+                    Dim t3 As Boolean = Await ObtenerAsientosYLineas()
+                End If
 
-            filter_man = New DgvFilterManager(Me.DataGridView1)
+                filter_man = New DgvFilterManager(Me.DataGridView1)
 
-            conexion.Close()
+                conexion.Close()
 
-            Label3.Text = DataGridView1.RowCount
-
-            _formFechasEditar.Close()
+                Label3.Text = DataGridView1.RowCount
+            Catch ex As Exception
+                MessageBox.Show(ex.Message, "Error al buscar facturas", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Finally
+                _formFechasEditar.Close()
+            End Try
 
             Await taskFechasEditar
 

@@ -45,6 +45,7 @@ Partial Public Class db_facturas_SAT
         sFormat.LineAlignment = StringAlignment.Center
         Dim headerBounds As New Rectangle(e.RowBounds.Left, e.RowBounds.Top, dgv.RowHeadersWidth, e.RowBounds.Height)
         e.Graphics.DrawString(rowNumber, MyBase.Font, SystemBrushes.ControlText, headerBounds, sFormat)
+        sFormat.Dispose()
 
     End Sub
 

@@ -245,6 +245,41 @@ Public Class BusquedaFacturasTDCTests
     End Sub
 
     <Fact>
+    Public Sub BuscarFacturas_SinColumnaDeLaCategoriaAvisaYQuitaLaBarra()
+        Dim esc = NuevoEscenario()
+        Using db As New PerfilesEntities
+            db.PERFILES_CATS.Find(esc.CatId).Column = "NO_EXISTE"
+            db.SaveChanges()
+        End Using
+        NuevoCargo(NuevoPayId(esc.CatId, esc, "PESOS", 1, 1), esc.Anio & "08", -100, "PAGO " & esc.Rfc)
+
+        Using frm = Abrir(esc)
+            Consultar(frm, "AGOSTO", esc.Anio, "AGOSTO", esc.Anio)
+            ' The warning is shown from the search's own thread.
+            Dim aviso As String = Nothing
+            Using reloj As New System.Windows.Forms.Timer With {.Interval = 200}
+                AddHandler reloj.Tick, Sub()
+                                           Dim caja = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal AndAlso f.InvokeRequired)
+                                           If caja Is Nothing OrElse aviso IsNot Nothing Then Return
+                                           aviso = caja.Text
+                                           caja.BeginInvoke(New Action(AddressOf caja.Close))
+                                       End Sub
+                reloj.Start()
+                Dim boton = Ctl(Of Button)(frm, "BtnBuscarFacturas")
+                boton.PerformClick()
+                Dim limite = Date.Now.AddMinutes(1)
+                Do Until aviso IsNot Nothing AndAlso boton.Enabled
+                    Assert.True(Date.Now < limite, "La búsqueda no terminó")
+                    Application.DoEvents()
+                    Thread.Sleep(10)
+                Loop
+            End Using
+            Assert.Equal("No se ha encontrado columna coincidente para la búsqueda.", aviso)
+            Assert.False(Ctl(Of ToolStripProgressBar)(frm, "PbarCurrentRow").Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Exportar_GuardaLasFilasDelGridEnLasColumnasDelReporte()
         Dim esc = NuevoEscenario()
         Dim payId = NuevoPayId(esc.CatId, esc, "PESOS", 1, 1)

@@ -35,6 +35,21 @@ Public Class CfdiTests
     End Sub
 
     <Fact>
+    Sub LeerXMLSumaRetencionesDelMismoImpuestoYLeeEscapesIvaYLocales()
+        Dim xml = Muestra.CfdiXml().Replace("ESCUELA KEMPER URGATE", "KEMPER &amp; URGATE").
+            Replace("<cfdi:Retencion Impuesto=""001"" Importe=""100.00""/>", "<cfdi:Retencion Impuesto=""001"" Importe=""100.00""/><cfdi:Retencion Impuesto=""002"" Importe=""10.00""/>").
+            Replace("Importe=""176.00""/>", "Importe=""176.00""/><cfdi:Traslado Impuesto=""003"" TipoFactor=""Tasa"" TasaOCuota=""0.080000"" Importe=""8.00""/>").
+            Replace("</cfdi:Complemento>", "<implocal:ImpuestosLocales xmlns:implocal=""http://www.sat.gob.mx/implocal"" TotaldeRetenciones=""5.00""><implocal:RetencionesLocales ImpLocRetenido=""ISN"" TasadeRetencion=""0.50"" Importe=""5.00""/></implocal:ImpuestosLocales></cfdi:Complemento>")
+        Dim lector As New CFDIReader()
+        lector.LeerXML(New enc_facturas With {.contenido_xml = Convert.ToBase64String(Encoding.UTF8.GetBytes(xml))})
+
+        Assert.Equal("KEMPER & URGATE", lector.e_nombre)
+        Assert.Equal("116.67", lector.retenciones_IVA)
+        Assert.Equal("176.00", lector.traslado_importe_IVA)
+        Assert.Equal("5.00", lector.traslado_importe_ish)
+    End Sub
+
+    <Fact>
     Sub LeerXMLSinBase64Lanza()
         Assert.Throws(Of FormatException)(Sub() Call New CFDIReader().LeerXML(New enc_facturas With {.contenido_xml = Muestra.CfdiXml()}))
     End Sub

@@ -77,6 +77,7 @@ Public Class DatosTests
     <InlineData(False, "'AB''C{u}'", "procesados", "4")>
     <InlineData(True, "", "procesados", "4")>
     <InlineData(True, "'AB''C{u}'", "no procesados", "1,5")>
+    <InlineData(True, Nothing, "todos", "1,2,4,5")>
     Async Function ObtenerPagosDevuelveLasFilasDelRangoEstadoPayIdsYGrupo(grupoUno As Boolean, payIds As String, estado As String, esperadas As String) As Task
         Dim u = Unico()
         Dim g As New PERFILES_GRUPOS With {.Nombre = "G" & u}
@@ -102,7 +103,7 @@ Public Class DatosTests
             ctx.SaveChanges()
         End Using
 
-        Dim tabla = Await TPagosDAO.ObtenerPagos(dia, dia.AddDays(2), If(payIds = "", String.Empty, payIds.Replace("{u}", u)), estado, If(grupoUno, 1, g.IdGrupo))
+        Dim tabla = Await TPagosDAO.ObtenerPagos(dia, dia.AddDays(2), payIds?.Replace("{u}", u), estado, If(grupoUno, 1, g.IdGrupo))
 
         Dim nuestras = filas.Select(Function(f) f.id_trans).ToList()
         Dim devueltas = tabla.Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("id_trans"))).Where(Function(id) nuestras.Contains(id)).OrderBy(Function(id) id)

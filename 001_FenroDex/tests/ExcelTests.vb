@@ -76,6 +76,18 @@ Public Class ExcelTests
         Finally
             File.Delete(ruta)
         End Try
+        ' With no "folio" row, row 1 is the header.
+        ruta = Libro(Sub(h)
+                         h.Cells("A1").Value = "Numero"
+                         h.Cells("A2").Value = "F-2"
+                     End Sub)
+        Try
+            Dim tabla = Utils.SolicitudDePagosToDataTable(ruta)
+            Assert.Equal("Numero", tabla.Columns(0).ColumnName)
+            Assert.Equal("F-2", Assert.Single(tabla.Rows.Cast(Of DataRow)())(0))
+        Finally
+            File.Delete(ruta)
+        End Try
     End Sub
 
 End Class

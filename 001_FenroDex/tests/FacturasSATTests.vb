@@ -195,6 +195,19 @@ Public Class FacturasSATTests
         Assert.Equal("555", Columna("ASIENTO_REL")(0))
     End Sub
 
+    <Fact>
+    Sub BuscarQueFallaMuestraElErrorYCierraLaEspera()
+        ' A reposición with no LINEA_CONTABLE cannot be read as a number.
+        Dim asiento = New Random().Next(100000000, 999999999)
+        Sql("conexionn", "INSERT INTO REPORTES_REPOSICIONES (ASIENTO, IdUsuario) VALUES (@p0, 0)", asiento)
+        Abrir(1)
+        Responder(MensajeLeido())
+        Buscar("chBusqFactFondoFijo", asiento.ToString())
+        Esperar(Function() Not Application.OpenForms.OfType(Of WaitDialog)().Any())
+        ' The error's own message box, not the wait window left open.
+        Assert.DoesNotContain("sin respuesta", Assert.Single(mensajes))
+    End Sub
+
     <Theory>
     <InlineData("ch_rfc", " ", "El campo Búsqueda no puede estar vacio.")>
     <InlineData("ch_importe", "", "El campo Búsqueda no puede estar vacio.")>

@@ -73,7 +73,7 @@ Public Class TransferenciaPagosFormTests
     End Sub
 
     Function Fila(asiento As Integer) As DataRow
-        Return Enumerable.Range(0, forma.GridView1.RowCount).Select(Function(i) forma.GridView1.GetDataRow(i)).First(Function(r) CInt(r("asiento")) = asiento)
+        Return Enumerable.Range(0, forma.GridView1.RowCount).Select(Function(i) forma.GridView1.GetDataRow(i)).First(Function(r) Convert.ToString(r("asiento")) = CStr(asiento))
     End Function
 
     Shared Function Asiento() As Integer
@@ -94,7 +94,7 @@ Public Class TransferenciaPagosFormTests
         Return codigo
     End Function
 
-    Function Pago(asiento As Integer, importe As Decimal, cat3 As String, concepto As String, Optional fecha As Date? = Nothing, Optional folio As String = Nothing) As Integer
+    Function Pago(asiento As Integer?, importe As Decimal?, cat3 As String, concepto As String, Optional fecha As Date? = Nothing, Optional folio As String = Nothing) As Integer
         Using ctx As New TPRep
             Dim p As New TRANSFERENCIAPAGOS With {.asiento = asiento, .fecha = If(fecha, dia), .importe = importe, .cat3 = cat3, .concepto = concepto, .unk1 = "7",
                 .status = "NO PROCESADO", .FOLIOFISCAL = folio, .IdUsuario = 7}
@@ -114,10 +114,10 @@ Public Class TransferenciaPagosFormTests
         Return folio
     End Function
 
-    Shared Function Gasto(asiento As Integer, Optional forma As String = "03") As String
+    Shared Function Gasto(asiento As Integer?, Optional forma As String = "03", Optional relacionado As String = Nothing) As String
         Dim folio = Guid.NewGuid().ToString()
         Using ctx As New GastosRep
-            ctx.gastos.Add(New gastos With {.asiento = asiento, .folio_fiscal = folio, .usuario = "ana", .metodo_pago = "PUE", .forma_de_pago = forma, .lineacontable = "9", .etatus = "VIGENTE"})
+            ctx.gastos.Add(New gastos With {.asiento = asiento, .asientorelacionado = relacionado, .folio_fiscal = folio, .usuario = "ana", .metodo_pago = "PUE", .forma_de_pago = forma, .lineacontable = "9", .etatus = "VIGENTE"})
             ctx.SaveChanges()
         End Using
         Return folio.ToUpper()
@@ -241,6 +241,8 @@ Public Class TransferenciaPagosFormTests
         Dim folio = Factura(Rfc(), dia, 25D)
         Consultar()
         forma.GridView1.FocusedRowHandle = 0
+        Dim hilos As New List(Of Integer)
+        AddHandler CType(forma.DataGridView1.DataSource, DataTable).ColumnChanged, Sub() hilos.Add(Thread.CurrentThread.ManagedThreadId)
 
         forma.TsmCancelaciones.PerformClick()
         Using ctx As New TransferenciaPagosCanceladosModel
@@ -251,6 +253,9 @@ Public Class TransferenciaPagosFormTests
         Assert.Equal({"PROCESADO", "*" & folio, "TRANSFERENCIA ELECTRÓNICA DE FONDOS", "PUE"}, {Fila(a1)("status"), Fila(a1)("UUID_Factura"), Fila(a1)("forma_de_pago"), Fila(a1)("metodo_pago")})
         Assert.Equal(3, forma.GridView1.RowCount)
         Assert.Equal("NO PROCESADO", Fila(a2)("status"))
+        ' The bound rows change on the form's own thread.
+        Assert.NotEmpty(hilos)
+        Assert.All(hilos, Sub(h) Assert.Equal(Thread.CurrentThread.ManagedThreadId, h))
         ' Stored, so a new Consultar shows them the same.
         Assert.All({p1, p2}.Select(AddressOf Registro), Sub(r) Assert.Equal({"PROCESADO", "*" & folio, "HERRAMIENTA"}, {r.status, r.FOLIOFISCAL, r.recuperacion_final}))
         Assert.Equal({"NO PROCESADO", Nothing}, {Registro(p3).status, Registro(p3).FOLIOFISCAL})
@@ -317,6 +322,9 @@ Public Class TransferenciaPagosFormTests
         Dim guardada = Factura(rfcA, dia, 700D)
         Dim libre = Factura(rfcA, dia.AddDays(1), 700D)
         Pago(Asiento(), -700D, "X", "OTRO DIA", dia.AddDays(-100), guardada)
+        ' A payment with no amount is searched as 0 and the pass goes on.
+        Dim sinImporte = Asiento()
+        Pago(sinImporte, Nothing, ge, "PAGO " & rfcA)
         Pago(a(0), -700D, ge, "PAGO " & rfcA)
         Pago(a(1), -300D, ge, "PAGO " & rfcB)
         Pago(a(2), -300D, ge, "PAGO " & rfcB)
@@ -329,7 +337,7 @@ Public Class TransferenciaPagosFormTests
 
         Llamar("RecuperaManualMetodoRFC")
 
-        Assert.Equal({libre, unica, "", "", ""}, a.Select(Function(x) Convert.ToString(Fila(x)("UUID_Factura"))))
+        Assert.Equal({libre, unica, "", "", "", ""}, a.Concat({sinImporte}).Select(Function(x) Convert.ToString(Fila(x)("UUID_Factura"))))
     End Sub
 
     <Fact>
@@ -343,6 +351,11 @@ Public Class TransferenciaPagosFormTests
         Pago(Asiento(), -1D, "X", "OTRO DIA", dia.AddDays(-100), tomado)
         Dim libre = Gasto(a2, "99")
         Gasto(a3)
+        ' An expense with no asiento of its own, found through its related entry, and a payment with no asiento.
+        Dim a4 = Asiento()
+        Pago(a4, -40D, "X", "PAGO")
+        Dim porRelacion = Gasto(Nothing, relacionado:=CStr(a4))
+        Pago(Nothing, -50D, "X", "PAGO")
         Consultar()
 
         Llamar("Busqueda_de_archivosPasoCuatro_TotalSaldoASaldarRevisas", New List(Of DataRow))
@@ -350,6 +363,7 @@ Public Class TransferenciaPagosFormTests
         Assert.Equal({uno, "Transferencia electrónica de fondos", "PUE", "MANUAL", "1"}, {Fila(a1)("UUID_Factura"), Fila(a1)("forma_de_pago"), Fila(a1)("metodo_pago"), Fila(a1)("recuperacion_final"), CStr(Fila(a1)("cantidad_de_facturas"))})
         Assert.Equal({libre, "Por definir", "2"}, {Fila(a2)("UUID_Factura"), Fila(a2)("forma_de_pago"), CStr(Fila(a2)("cantidad_de_facturas"))})
         Assert.Equal("", Convert.ToString(Fila(a3)("UUID_Factura")))
+        Assert.Equal(porRelacion, Fila(a4)("UUID_Factura"))
     End Sub
 
     <Fact>

@@ -49,7 +49,8 @@ namespace Lorletia.Cfdv33
         public Comprobante Comprobante
         {
             get { return _comprobante; }
-            set { _comprobante = value; }
+            // A new Comprobante drops the line items copied from the old one.
+            set { _comprobante = value; _lstConceptos = null; }
         }
 
         public ComprobanteAddenda Addenda
@@ -75,9 +76,9 @@ namespace Lorletia.Cfdv33
 
         public List<ComprobanteConcepto> Conceptos
         {
-            // The first read copies Comprobante.Conceptos into a list and keeps it. Edits to this
-            // list do not reach the Comprobante, and assigning a new Comprobante later does not
-            // rebuild it. A null Conceptos array makes the copy throw.
+            // The first read copies Comprobante.Conceptos into a list and keeps it until a new
+            // Comprobante is assigned. Edits to this list do not reach the Comprobante. A null
+            // Conceptos array makes the copy throw.
             get { if (_lstConceptos == null)
                     _lstConceptos = new List<ComprobanteConcepto>(_comprobante.Conceptos);
                 

@@ -20,17 +20,20 @@ public class CfdV33Tests
     }
 
     [Fact]
-    public void ConceptosIsCopiedOnFirstReadAndKept()
+    public void ConceptosIsCopiedOnFirstReadAndKeptUntilAnotherComprobante()
     {
         var first = new ComprobanteConcepto();
         var c = new Comprobante { Conceptos = new[] { first } };
         var view = new CfdV33(c);
         var list = view.Conceptos;
         c.Conceptos = new[] { new ComprobanteConcepto(), new ComprobanteConcepto() };
-        view.Comprobante = new Comprobante();
         Assert.Same(list, view.Conceptos);
         Assert.Single(view.Conceptos);
         Assert.Same(first, view.Conceptos[0]);
+
+        var other = new ComprobanteConcepto();
+        view.Comprobante = new Comprobante { Conceptos = new[] { other } };
+        Assert.Same(other, Assert.Single(view.Conceptos));
     }
 
     [Fact]
