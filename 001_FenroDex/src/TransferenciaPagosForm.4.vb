@@ -156,10 +156,10 @@ Partial Public Class TransferenciaPagosForm
                         Dim fechaMaxGE As DateTime = DiaFechaEnc.AddDays(ToleranciaGEDiasBusqueda)
                         Dim fechaMinGE As DateTime = DiaFechaEnc.AddDays(-1 * ToleranciaGEDiasBusqueda)
 
-                        ' The four groups leave out any spaces or hyphens, so the RFC compares with
-                        ' em_rfc as it is stored.
+                        ' The spaces and hyphens that the pattern accepts between the parts are
+                        ' dropped, so the RFC compares with em_rfc as it is stored.
                         Dim ConceptoRFCGEMatch As Match = Regex.Match(Concepto, Patron)
-                        Dim ConceptoRFCGE As String = ConceptoRFCGEMatch.Groups(1).Value & ConceptoRFCGEMatch.Groups(2).Value & ConceptoRFCGEMatch.Groups(3).Value & ConceptoRFCGEMatch.Groups(4).Value 'RFC completo
+                        Dim ConceptoRFCGE As String = ConceptoRFCGEMatch.Value.Replace(" ", "").Replace("-", "") 'RFC completo
 
                         If ConceptoRFCGEMatch.Success Then
                             ' Cancelled invoices are excluded. ToList loads the candidates so the
@@ -353,7 +353,7 @@ Partial Public Class TransferenciaPagosForm
 
                         ''-----Aqui hay que buscar el importe en las posiciones de retencion, y mas arriba en donde se encuentran las percepciones
                         Dim match3 = Regex.Match(Concepto, Patron)
-                        Dim RFC As String = match3.Groups(1).Value & match3.Groups(2).Value & match3.Groups(3).Value & match3.Groups(4).Value 'RFC completo
+                        Dim RFC As String = match3.Value.Replace(" ", "").Replace("-", "") 'RFC completo
                         If match3.Success Then
                             ' Same inclusive window logic as GE, using the OC day tolerance.
                             Dim fechaMaxOC As DateTime = DiaFechaEnc.AddDays(ToleranciaOCDiasBusqueda)
