@@ -1,6 +1,5 @@
 Imports System.Data.Common
 Imports System.Data.Entity
-Imports Conexion = System.Data.Entity.Database
 
 Public Class TransferenciaPagosCanceladosModel
     Inherits DbContext
@@ -13,7 +12,7 @@ Public Class TransferenciaPagosCanceladosModel
         ' A null initializer means Entity Framework never creates, migrates or checks the database
         ' schema for this context, so the table and columns must already exist and match the
         ' model. The setting is per context type, so each construction repeats the same setting.
-        Conexion.SetInitializer(Of TransferenciaPagosCanceladosModel)(Nothing)
+        Database.SetInitializer(Of TransferenciaPagosCanceladosModel)(Nothing)
 
     End Sub
 
