@@ -18,10 +18,8 @@ Module TPagosDAO
     ''' </summary>
     Private Async Function Conectar() As Task
 
-        Dim cs As String
         _conexion = New SqlConnection
-        cs = Configuration.ConfigurationManager.ConnectionStrings("conexionn").ToString
-        _conexion.ConnectionString = cs
+        _conexion.ConnectionString = Configuration.ConfigurationManager.ConnectionStrings("conexionn").ToString
 
         Await _conexion.OpenAsync()
 
