@@ -11,8 +11,6 @@ Module TextoUtils
         ' Matching is case-sensitive, and a null texto throws.
         Dim match As Match = Regex.Match(texto, patron)
         ' No match yields an empty string; matched separators are kept.
-        Dim groupText As String = match.Groups(0).Value.ToUpper
-
-        Return groupText
+        Return match.Groups(0).Value.ToUpper
     End Function
 End Module
