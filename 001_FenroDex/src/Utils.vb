@@ -26,11 +26,9 @@ Module Utils
                     ' A blank header cell still gets a column, named after its number (e.g.
                     ' "Columna 3"), so table positions keep matching sheet columns.
                     Dim columnName As String = "Columna " & ccolumn
-                    Dim celdatitulo As Object = worksheet.Cells(rowStart, ccolumn).Value
-                    If Not celdatitulo Is Nothing Then
-                        Dim celda As Object = celdatitulo
-                        celda = worksheet.Cells(rowStart, ccolumn).Value
-                        columnName = celdatitulo.ToString
+                    Dim celda As Object = worksheet.Cells(rowStart, ccolumn).Value
+                    If Not celda Is Nothing Then
+                        columnName = celda.ToString
                         If dtResult.Columns.Contains(columnName) Then
                             ' A repeated header gets its column number appended, e.g. a second
                             ' "Importe" in column 5 becomes "Importe_5".
@@ -102,11 +100,9 @@ Module Utils
                     Next
                     For ccolumn As Integer = worksheet.Dimension.Start.Column To worksheet.Dimension.End.Column
                         Dim columnName As String = "Columna " & ccolumn
-                        Dim celdatitulo As Object = worksheet.Cells(rowStart - 1, ccolumn).Value
-                        If Not celdatitulo Is Nothing Then
-                            Dim celda As Object = celdatitulo
-                            celda = worksheet.Cells(rowStart - 1, ccolumn).Value
-                            columnName = celdatitulo.ToString
+                        Dim celda As Object = worksheet.Cells(rowStart - 1, ccolumn).Value
+                        If Not celda Is Nothing Then
+                            columnName = celda.ToString
                             If dtResult.Columns.Contains(columnName) Then
                                 columnName = columnName & "_" & ccolumn
                             End If
