@@ -114,9 +114,9 @@ Public Class CFDIReader
     Public Property retenciones_NU As String
     Public Property retenciones_IVA_TEX As String
     Public Property retenciones_ISR_TEX As String
-    Public Property primervalor As String
-    Public Property segundovalor As String
-    Public Property tecervalor As String
+    Public Property retencion_impuesto As String
+    Public Property retencion_importe As String
+    Public Property retencion_tasa As String
     Public Property FECHA_RE As DateTime
     Public Property cuenta_veces As Int32
     Public Property rfc As String
@@ -551,18 +551,18 @@ Public Class CFDIReader
                     End If
                     If reader.Name.ToLower.Equals("cfdi:retencion") Or reader.Name.ToLower.Equals("retencion") Then
                         If reader.HasAttributes Then
-                            Me.primervalor = "" : Me.segundovalor = "" : Me.tecervalor = ""
+                            Me.retencion_impuesto = "" : Me.retencion_importe = "" : Me.retencion_tasa = ""
                             While reader.MoveToNextAttribute()
-                                ' primervalor, segundovalor and tecervalor hold Impuesto, Importe
-                                ' and Tasa of the Retencion currently being read.
+                                ' retencion_impuesto, retencion_importe and retencion_tasa hold Impuesto,
+                                ' Importe and Tasa of the Retencion currently being read.
                                 If reader.Name.ToLower.Equals("impuesto") Then
-                                    Me.primervalor = reader.Value
+                                    Me.retencion_impuesto = reader.Value
                                 End If
                                 If reader.Name.ToLower.Equals("importe") Then
-                                    Me.segundovalor = reader.Value
+                                    Me.retencion_importe = reader.Value
                                 End If
                                 If reader.Name.ToLower.Equals("tasa") Then
-                                    Me.tecervalor = reader.Value
+                                    Me.retencion_tasa = reader.Value
                                 End If
                                 ' This test runs after every attribute, so it fires once Impuesto
                                 ' and Importe have both been read, in whatever order they appear.
@@ -570,18 +570,18 @@ Public Class CFDIReader
                                 ' Nothing qualifies until an Impuestos element with
                                 ' TotalImpuestosRetenidos has been read earlier in the document.
                                 ' Both the name form and the numeric code of the tax are accepted.
-                                If (Me.primervalor = "IVA" Or Me.primervalor = "002") And Me.segundovalor <> "" And Me.tecervalor = "" And Me.totalImpuestosRetenidos <> "" Then
-                                    Me.retenciones_IVA = CDec(If(Me.retenciones_IVA, "0")) + CDec(Me.segundovalor)
+                                If (Me.retencion_impuesto = "IVA" Or Me.retencion_impuesto = "002") And Me.retencion_importe <> "" And Me.retencion_tasa = "" And Me.totalImpuestosRetenidos <> "" Then
+                                    Me.retenciones_IVA = CDec(If(Me.retenciones_IVA, "0")) + CDec(Me.retencion_importe)
                                     ' Clearing the pair stops the same Importe from being added
                                     ' again as the remaining attributes of this element are
                                     ' visited.
-                                    Me.primervalor = ""
-                                    Me.segundovalor = ""
+                                    Me.retencion_impuesto = ""
+                                    Me.retencion_importe = ""
                                 End If
-                                If (Me.primervalor = "ISR" Or Me.primervalor = "001") And Me.segundovalor <> "" And Me.tecervalor = "" And Me.totalImpuestosRetenidos <> "" Then
-                                    Me.retenciones_ISR = CDec(If(Me.retenciones_ISR, "0")) + CDec(Me.segundovalor)
-                                    Me.primervalor = ""
-                                    Me.segundovalor = ""
+                                If (Me.retencion_impuesto = "ISR" Or Me.retencion_impuesto = "001") And Me.retencion_importe <> "" And Me.retencion_tasa = "" And Me.totalImpuestosRetenidos <> "" Then
+                                    Me.retenciones_ISR = CDec(If(Me.retenciones_ISR, "0")) + CDec(Me.retencion_importe)
+                                    Me.retencion_impuesto = ""
+                                    Me.retencion_importe = ""
                                 End If
                             End While
                         End If
