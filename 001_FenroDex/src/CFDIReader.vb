@@ -143,9 +143,7 @@ Public Class CFDIReader
     ''' </summary>
     Public Function ObtenerXMLValido(XMLString As String) As String
         Dim bytes As Byte() = Encoding.UTF8.GetBytes(XMLString)
-        Dim s As String = Encoding.UTF8.GetString(bytes)
-
-        Dim textoXML As String = s
+        Dim textoXML As String = Encoding.UTF8.GetString(bytes)
         Dim cadena As String = String.Empty
         Dim newtexto As String = String.Empty
 
@@ -179,11 +177,10 @@ Public Class CFDIReader
         ' property is set.
         Dim data As Byte() = System.Convert.FromBase64String(factura.contenido_xml)
         Dim decodedString As String = System.Text.Encoding.UTF8.GetString(data)
-        Dim result_S As String = decodedString
 
         ' The decoded text goes through the same check again, so content encoded twice is
         ' unwrapped a second time whenever Base64Utils.IsBase64 accepts it.
-        Dim newtexto As String = ObtenerXMLValido(result_S)
+        Dim newtexto As String = ObtenerXMLValido(decodedString)
         Dim document As New XmlDocument()
         document.LoadXml(newtexto)
 
