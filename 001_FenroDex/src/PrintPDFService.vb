@@ -473,8 +473,7 @@ Module PrintPDFService
 
         ' MemoryStream.ToArray still works after the stream is closed. It must run after
         ' document.Close so the PDF trailer has been written.
-        Dim bytearray() As Byte = stream.ToArray()
-        Return bytearray
+        Return stream.ToArray()
     End Function
 
     ''' <summary>
