@@ -367,7 +367,7 @@ Module TranslateCFDICatalogsToLegible
         Else
 
             ' Unknown codes are returned exactly as given, with their original casing.
-            Return Moneda.ToString()
+            Return Moneda
 
         End If
 
