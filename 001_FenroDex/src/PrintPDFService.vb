@@ -177,7 +177,6 @@ Module PrintPDFService
 
         ''''Contenedor principal
         Dim principal = New iText.Layout.Element.Table(iText.Layout.Properties.UnitValue.CreatePercentArray(New Single() {100}))
-        Dim principalRowCount As Integer = 0
 
         '''''CFDI - Cabecera
         Dim cabTable = New iText.Layout.Element.Table(iText.Layout.Properties.UnitValue.CreatePercentArray(New Single() {50, 50}))
