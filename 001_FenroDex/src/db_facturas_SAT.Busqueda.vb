@@ -288,8 +288,8 @@ Partial Public Class db_facturas_SAT
 
             End If
 
-            Dim _formFechasEditar As New WaitDialog("Obteniendo datos del servidor, espere por favor...")
-            Dim taskFechasEditar As Task(Of DialogResult) = _formFechasEditar.ShowDialogAsync()
+            Dim formEspera As New WaitDialog("Obteniendo datos del servidor, espere por favor...")
+            Dim taskEspera As Task(Of DialogResult) = formEspera.ShowDialogAsync()
 
             ' The wait window closes however the search ends, and an error is shown to the user.
             Try
@@ -410,10 +410,10 @@ Partial Public Class db_facturas_SAT
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Error al buscar facturas", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
-                _formFechasEditar.Close()
+                formEspera.Close()
             End Try
 
-            Await taskFechasEditar
+            Await taskEspera
 
         Else
 
