@@ -25,7 +25,7 @@ Partial Public Class db_facturas_SAT
 
     Private Async Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
 
-        Dim monto_entero As Decimal
+        Dim monto As Decimal
 
         If ch_rfc.Checked = True Or ch_importe.Checked = True Or ch_nombre.Checked = True Or Me.ch_lista_rfc.Checked = True Or Me.chFolioFiscal.Checked = True Or Me.chBusqFactFondoFijo.Checked = True Then
 
@@ -47,7 +47,7 @@ Partial Public Class db_facturas_SAT
                     MessageBox.Show("El campo Búsqueda no puede estar vacio.", "Criterio de filtrado", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
 
-                ElseIf Not Decimal.TryParse(Me.txtBusqueda.Text.Trim, monto_entero) Then
+                ElseIf Not Decimal.TryParse(Me.txtBusqueda.Text.Trim, monto) Then
 
                     MessageBox.Show("El campo Búsqueda debe de contener un valor númerico válido.", "Criterio de filtrado", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
