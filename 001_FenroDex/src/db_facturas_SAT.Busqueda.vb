@@ -399,7 +399,7 @@ Partial Public Class db_facturas_SAT
                 End If
 
                 If Not ch_lista_rfc.Checked And Not chBusqFactFondoFijo.Checked Then
-                    Dim t3 As Boolean = Await ObtenerAsientosYLineas()
+                    Await ObtenerAsientosYLineas()
                 End If
 
                 filter_man = New DgvFilterManager(Me.DataGridView1)
