@@ -197,8 +197,7 @@ Partial Public Class db_facturas_SAT
         Dim exApp As New Excel.Application
         exApp.Visible = True
         Dim exLibro As Excel.Workbook = exApp.Workbooks.Add()
-        Dim exHoja As Excel.Worksheet = DirectCast(exLibro.Worksheets(1), Excel.Worksheet)
-        Dim hoja As Excel.Worksheet = exHoja
+        Dim hoja As Excel.Worksheet = DirectCast(exLibro.Worksheets(1), Excel.Worksheet)
         hoja.Activate()
 
         Dim Letra, LetraFinal As Char
