@@ -357,7 +357,7 @@ Partial Public Class db_facturas_SAT
         ' incrementing it. It yields the same letters as the header loop.
         For Each columna As DataGridViewColumn In DataGridView1.Columns
             If columna.Visible Then
-                rango = hoja.Range(Prefijo & Letra & CShort(1).ToString(), Prefijo & Letra & (FilaFinal - 1).ToString())
+                rango = hoja.Range(Prefijo & Letra & FilaEncabezado.ToString(), Prefijo & Letra & (FilaFinal - 1).ToString())
                 rango.BorderAround(, Excel.XlBorderWeight.xlThin, Excel.XlColorIndex.xlColorIndexAutomatic)
                 If Letra = "Z" Then
                     Letra = "A"c
@@ -371,7 +371,7 @@ Partial Public Class db_facturas_SAT
             End If
         Next
 
-        rangoTotal = hoja.Range("A" & CShort(1).ToString(), PrefijoFinal & LetraFinal & (FilaFinal - 1).ToString())
+        rangoTotal = hoja.Range("A" & FilaEncabezado.ToString(), PrefijoFinal & LetraFinal & (FilaFinal - 1).ToString())
         rangoTotal.Select()
         rangoTotal.Columns.AutoFit()
         hoja = Nothing
