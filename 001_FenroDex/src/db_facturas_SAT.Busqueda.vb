@@ -59,8 +59,8 @@ Partial Public Class db_facturas_SAT
             MiDataset.Tables.Clear()
             DataGridView1.DataSource = Nothing
 
-            Dim fecha1 As Date = CType(date1.Text.ToString, Date)
-            Dim fecha2 As Date = CType(date2.Text.ToString, Date)
+            Dim fecha1 As Date = CType(date1.Text, Date)
+            Dim fecha2 As Date = CType(date2.Text, Date)
 
             Dim year As String = fecha1.Year.ToString()
             Dim month As String = fecha1.Month.ToString()
