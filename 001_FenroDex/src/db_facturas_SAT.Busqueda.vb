@@ -380,21 +380,21 @@ Partial Public Class db_facturas_SAT
                     DataGridView1.Columns(17).Width = 150
 
                     DataGridView1.Columns(8).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                    DataGridView1.Columns(8).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(8).DefaultCellStyle.Format = "#,##0.00"
                     DataGridView1.Columns(9).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                    DataGridView1.Columns(9).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(9).DefaultCellStyle.Format = "#,##0.00"
                     DataGridView1.Columns(10).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                    DataGridView1.Columns(10).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(10).DefaultCellStyle.Format = "#,##0.00"
                     DataGridView1.Columns(11).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                    DataGridView1.Columns(11).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(11).DefaultCellStyle.Format = "#,##0.00"
                     DataGridView1.Columns(12).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                    DataGridView1.Columns(12).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(12).DefaultCellStyle.Format = "#,##0.00"
                     DataGridView1.Columns(13).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                    DataGridView1.Columns(13).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(13).DefaultCellStyle.Format = "#,##0.00"
                     DataGridView1.Columns(14).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                    DataGridView1.Columns(14).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(14).DefaultCellStyle.Format = "#,##0.00"
                     DataGridView1.Columns(15).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-                    DataGridView1.Columns(15).DefaultCellStyle.Format = Format("#,##0.00", "")
+                    DataGridView1.Columns(15).DefaultCellStyle.Format = "#,##0.00"
 
                 End If
 
