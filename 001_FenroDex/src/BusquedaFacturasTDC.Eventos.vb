@@ -65,7 +65,7 @@ Partial Public Class BusquedaFacturasTDC
     Private Sub BtnConsultar_Click(sender As Object, e As EventArgs) Handles BtnConsultar.Click
         TablaTDC = Nothing
         Try
-            ProcesarFacturasUsingConcurrentRanges3(True)
+            ProcesarFacturas(True)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error al buscar facturas", MessageBoxButtons.OK, MessageBoxIcon.Error)
             HabilitarControles()
@@ -76,7 +76,7 @@ Partial Public Class BusquedaFacturasTDC
         LblStatus.Text = "Buscando facturas..."
         PbarCurrentRow.Visible = True
         Try
-            Await Task.Run(Sub() ProcesarFacturasUsingConcurrentRanges3())
+            Await Task.Run(Sub() ProcesarFacturas())
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error al buscar facturas", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

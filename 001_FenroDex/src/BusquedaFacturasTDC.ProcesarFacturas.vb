@@ -7,7 +7,7 @@ Imports MoreLinq
 Partial Public Class BusquedaFacturasTDC
     Inherits Form
 
-    Private Sub ProcesarFacturasUsingConcurrentRanges3(Optional soloConsultar As Boolean = False)
+    Private Sub ProcesarFacturas(Optional soloConsultar As Boolean = False)
         If InvokeRequired Then
             Invoke(New Action(AddressOf DeshabilitarControles))
         Else
