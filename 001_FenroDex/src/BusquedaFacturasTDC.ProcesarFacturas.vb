@@ -406,9 +406,9 @@ Partial Public Class BusquedaFacturasTDC
                                                     textoItem = itemTDC("TEXTO").ToString()
                                                 End If
 
-                                                Dim folioIdentified As String = TextoUtils.ContieneRFC(textoItem)
+                                                Dim rfcIdentificado As String = TextoUtils.ContieneRFC(textoItem)
 
-                                                If Not String.IsNullOrEmpty(folioIdentified) Then
+                                                If Not String.IsNullOrEmpty(rfcIdentificado) Then
                                                     If columnaCategoria IsNot Nothing Then
                                                         If perfilProv IsNot Nothing Then
                                                             Dim toleranciaRegla = perfilProv.TipoTolerancia
@@ -427,7 +427,7 @@ Partial Public Class BusquedaFacturasTDC
 
                                                             Dim facturasFiltered = (From enc In facturasIterator
                                                                                     Where
-                                                                                    enc.em_rfc.ToUpper = folioIdentified.ToUpper And
+                                                                                    enc.em_rfc.ToUpper = rfcIdentificado.ToUpper And
                                                                                     enc.total >= CDec(totalTolerance) And
                                                                                     enc.total <= CDec(searchTolerance)).ToHashSet
 
