@@ -413,23 +413,23 @@ Partial Public Class BusquedaFacturasTDC
                                                         If perfilProv IsNot Nothing Then
                                                             Dim toleranciaRegla = perfilProv.TipoTolerancia
 
-                                                            Dim totalTolerance As Decimal = 0
-                                                            Dim searchTolerance As Decimal = 0
+                                                            Dim limiteInferior As Decimal = 0
+                                                            Dim limiteSuperior As Decimal = 0
                                                             Dim importeAbsoluto As Decimal = Math.Abs(importeRecuperar)
 
                                                             If toleranciaRegla = "PORCENTAJE" Then
-                                                                totalTolerance = importeRecuperar - importeRecuperar * (perfilProv.ToleranciaAbajo / 100)
-                                                                searchTolerance = importeRecuperar + importeRecuperar * (perfilProv.ToleranciaArriba / 100)
+                                                                limiteInferior = importeRecuperar - importeRecuperar * (perfilProv.ToleranciaAbajo / 100)
+                                                                limiteSuperior = importeRecuperar + importeRecuperar * (perfilProv.ToleranciaArriba / 100)
                                                             ElseIf toleranciaRegla = "PESOS" Then
-                                                                totalTolerance = importeRecuperar - perfilProv.ToleranciaAbajo
-                                                                searchTolerance = importeRecuperar + perfilProv.ToleranciaArriba
+                                                                limiteInferior = importeRecuperar - perfilProv.ToleranciaAbajo
+                                                                limiteSuperior = importeRecuperar + perfilProv.ToleranciaArriba
                                                             End If
 
                                                             Dim facturasFiltered = (From enc In facturasIterator
                                                                                     Where
                                                                                     enc.em_rfc.ToUpper = rfcIdentificado.ToUpper And
-                                                                                    enc.total >= CDec(totalTolerance) And
-                                                                                    enc.total <= CDec(searchTolerance)).ToHashSet
+                                                                                    enc.total >= CDec(limiteInferior) And
+                                                                                    enc.total <= CDec(limiteSuperior)).ToHashSet
 
                                                             Dim facturasNoUsadas = facturasFiltered.Where(Function(factura) Not rdb.REPORTES_TDC.Any(Function(r) r.FOLIO_FISCAL = factura.folio_fiscal.ToUpper)).ToHashSet
 
