@@ -428,8 +428,8 @@ Partial Public Class BusquedaFacturasTDC
                                                             Dim facturasFiltered = (From enc In facturasIterator
                                                                                     Where
                                                                                     enc.em_rfc.ToUpper = rfcIdentificado.ToUpper And
-                                                                                    enc.total >= CDec(limiteInferior) And
-                                                                                    enc.total <= CDec(limiteSuperior)).ToHashSet
+                                                                                    enc.total >= limiteInferior And
+                                                                                    enc.total <= limiteSuperior).ToHashSet
 
                                                             Dim facturasNoUsadas = facturasFiltered.Where(Function(factura) Not rdb.REPORTES_TDC.Any(Function(r) r.FOLIO_FISCAL = factura.folio_fiscal.ToUpper)).ToHashSet
 
