@@ -78,10 +78,10 @@ Partial Public Class BusquedaFacturasTDC
                     Dim mesFinalNumber As Integer = ObtenerNumeroMes(periodoFinal)
 
                     Dim anioInicial = TxtAnyoInicial.Value
-                    Dim anioFInal = TxtAnyoFinal.Value
+                    Dim anioFinal = TxtAnyoFinal.Value
 
                     Dim fechaInicial = New DateTime(anioInicial, mesInicialNumber, 1, 0, 0, 0)
-                    Dim fechaFinal = New DateTime(anioFInal, mesFinalNumber, 1, 23, 59, 59)
+                    Dim fechaFinal = New DateTime(anioFinal, mesFinalNumber, 1, 23, 59, 59)
 
                     Dim meses = New List(Of String)
 
