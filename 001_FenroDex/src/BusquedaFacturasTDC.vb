@@ -71,8 +71,8 @@ Partial Public Class BusquedaFacturasTDC
     ''' holds, for example 9 to "SEPTIEMBRE" and back to 9. Values outside 1 through 12 return
     ''' String.Empty.
     ''' </summary>
-    Private Function ObtenerNombreMes(ByVal NombreMes As Integer) As String
-        Select Case NombreMes
+    Private Function ObtenerNombreMes(ByVal NumeroMes As Integer) As String
+        Select Case NumeroMes
             Case 1
                 Return "ENERO"
             Case 2
