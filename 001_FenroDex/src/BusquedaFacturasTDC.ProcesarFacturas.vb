@@ -96,35 +96,35 @@ Partial Public Class BusquedaFacturasTDC
                     Dim result = From lineas In rdb.REPORTES_TDC Where meses.Contains(lineas.PERIODO)
                                  Order By lineas.ID_PAGO
 
-                    For Each item4 In result
+                    For Each cargo In result
                         Dim row As DataRow = TablaTDC.NewRow
-                        row("ID_PAGO") = item4.ID_PAGO
-                        row("NUM_PROV") = If(item4.NUM_PROV, DBNull.Value)
-                        row("NOM_PROV") = If(item4.NOM_PROV, DBNull.Value)
-                        row("NUM_CLIENTE") = If(item4.NUM_CLIENTE, DBNull.Value)
-                        row("NOM_CLIENTE") = If(item4.NOM_CLIENTE, DBNull.Value)
-                        row("NUM_FACTURA") = If(item4.NUM_FACTURA, DBNull.Value)
-                        row("CAT1") = If(item4.CAT1, DBNull.Value)
-                        row("CAT2") = If(item4.CAT2, DBNull.Value)
-                        row("CAT3") = If(item4.CAT3, DBNull.Value)
-                        row("CAT4") = If(item4.CAT4, DBNull.Value)
-                        row("CAT5") = If(item4.CAT5, DBNull.Value)
-                        row("CAT6") = If(item4.CAT6, DBNull.Value)
-                        row("CAT7") = If(item4.CAT7, DBNull.Value)
-                        row("TA") = If(item4.TA, DBNull.Value)
-                        row("ASIENTO") = If(item4.ASIENTO, DBNull.Value)
-                        row("LC") = If(item4.LC, DBNull.Value)
-                        row("FECHA_ASIENTO") = If(item4.FECHA_ASIENTO, DBNull.Value)
-                        row("PERIODO") = If(item4.PERIODO, DBNull.Value)
-                        row("CUENTA") = If(item4.CUENTA, DBNull.Value)
-                        row("CI") = If(item4.CI, DBNull.Value)
-                        row("TEXTO") = If(item4.TEXTO, DBNull.Value)
-                        row("IMPORTE") = If(item4.IMPORTE, DBNull.Value)
-                        row("USUARIO") = If(item4.USUARIO, DBNull.Value)
-                        row("STATUS") = If(item4.STATUS, DBNull.Value)
-                        row("FOLIO_FISCAL") = If(item4.FOLIO_FISCAL, DBNull.Value)
-                        row("PERIODO_INICIAL") = If(item4.PERIODO_INICIAL, DBNull.Value)
-                        row("PERIODO_FINAL") = If(item4.PERIODO_FINAL, DBNull.Value)
+                        row("ID_PAGO") = cargo.ID_PAGO
+                        row("NUM_PROV") = If(cargo.NUM_PROV, DBNull.Value)
+                        row("NOM_PROV") = If(cargo.NOM_PROV, DBNull.Value)
+                        row("NUM_CLIENTE") = If(cargo.NUM_CLIENTE, DBNull.Value)
+                        row("NOM_CLIENTE") = If(cargo.NOM_CLIENTE, DBNull.Value)
+                        row("NUM_FACTURA") = If(cargo.NUM_FACTURA, DBNull.Value)
+                        row("CAT1") = If(cargo.CAT1, DBNull.Value)
+                        row("CAT2") = If(cargo.CAT2, DBNull.Value)
+                        row("CAT3") = If(cargo.CAT3, DBNull.Value)
+                        row("CAT4") = If(cargo.CAT4, DBNull.Value)
+                        row("CAT5") = If(cargo.CAT5, DBNull.Value)
+                        row("CAT6") = If(cargo.CAT6, DBNull.Value)
+                        row("CAT7") = If(cargo.CAT7, DBNull.Value)
+                        row("TA") = If(cargo.TA, DBNull.Value)
+                        row("ASIENTO") = If(cargo.ASIENTO, DBNull.Value)
+                        row("LC") = If(cargo.LC, DBNull.Value)
+                        row("FECHA_ASIENTO") = If(cargo.FECHA_ASIENTO, DBNull.Value)
+                        row("PERIODO") = If(cargo.PERIODO, DBNull.Value)
+                        row("CUENTA") = If(cargo.CUENTA, DBNull.Value)
+                        row("CI") = If(cargo.CI, DBNull.Value)
+                        row("TEXTO") = If(cargo.TEXTO, DBNull.Value)
+                        row("IMPORTE") = If(cargo.IMPORTE, DBNull.Value)
+                        row("USUARIO") = If(cargo.USUARIO, DBNull.Value)
+                        row("STATUS") = If(cargo.STATUS, DBNull.Value)
+                        row("FOLIO_FISCAL") = If(cargo.FOLIO_FISCAL, DBNull.Value)
+                        row("PERIODO_INICIAL") = If(cargo.PERIODO_INICIAL, DBNull.Value)
+                        row("PERIODO_FINAL") = If(cargo.PERIODO_FINAL, DBNull.Value)
 
                         'Aqui agregamos datos del catálogo de cuentas y filtros
                         Dim categoriaSelected As DataRowView = Nothing
@@ -141,8 +141,8 @@ Partial Public Class BusquedaFacturasTDC
                         Dim categoria As String = Convert.ToString(categoriaSelected.Row("Codigo"))
                         Dim catId = Convert.ToInt32(categoriaSelected.Row("CatId"))
 
-                        Dim propInstance = item4.GetType().GetProperty(categoria)
-                        Dim catValue As String = Convert.ToString(propInstance.GetValue(item4))
+                        Dim propInstance = cargo.GetType().GetProperty(categoria)
+                        Dim catValue As String = Convert.ToString(propInstance.GetValue(cargo))
 
                         If catValue IsNot Nothing And catValue <> "" Then
                             'Debemos buscar el recuperación por ese CatId 
