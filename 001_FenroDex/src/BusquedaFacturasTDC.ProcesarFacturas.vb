@@ -275,7 +275,7 @@ Partial Public Class BusquedaFacturasTDC
 
                         Dim catId As Integer = Convert.ToInt32(perfilCategoria.Row("CatId"))
 
-                        Dim catCuenta = (From cat2 In rdb3.PERFILES_CATS Where cat2.CatId = catId).SingleOrDefault()
+                        Dim catCuenta = (From cat In rdb3.PERFILES_CATS Where cat.CatId = catId).SingleOrDefault()
 
                         Dim columnaCategoria = TablaTDC.Columns.Cast(Of DataColumn).Where(Function(c) c.ColumnName = catCuenta.Column).FirstOrDefault()
 
