@@ -87,8 +87,8 @@ Partial Public Class BusquedaFacturasTDC
 
                     Dim monthsBetweenDatesIterator = DateUtils.MonthsBetween(fechaInicial, fechaFinal)
 
-                    For Each iterator As Tuple(Of Integer, Integer) In monthsBetweenDatesIterator
-                        Dim periodo As String = Convert.ToString(iterator.Item2) & Convert.ToString(iterator.Item1).PadLeft(2, "0"c)
+                    For Each mesAnio As Tuple(Of Integer, Integer) In monthsBetweenDatesIterator
+                        Dim periodo As String = Convert.ToString(mesAnio.Item2) & Convert.ToString(mesAnio.Item1).PadLeft(2, "0"c)
 
                         meses.Add(periodo)
                     Next
