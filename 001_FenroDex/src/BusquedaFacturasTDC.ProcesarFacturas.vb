@@ -146,9 +146,9 @@ Partial Public Class BusquedaFacturasTDC
 
                         If catValue IsNot Nothing And catValue <> "" Then
                             'Debemos buscar el recuperación por ese CatId 
-                            Dim perfil = (From catCuenta In rdb3.PERFILES_PAYIDS
-                                          Where catCuenta.CatId = catId And catCuenta.PayIdCode.ToLower = catValue.ToLower
-                                          Select catCuenta).SingleOrDefault
+                            Dim perfil = (From payId In rdb3.PERFILES_PAYIDS
+                                          Where payId.CatId = catId And payId.PayIdCode.ToLower = catValue.ToLower
+                                          Select payId).SingleOrDefault
 
                             If perfil IsNot Nothing Then
                                 row("RECUPERACION") = perfil.Recuperacion
