@@ -111,7 +111,7 @@ Partial Public Class TransferenciaPagosForm
             Dim sinFactura = filas.Where(Function(x) Convert.ToString(x("UUID_Factura")) = "").ToList()
 
             ListaFoliosFiscalesFacturas.Clear()
-            Busqueda_de_archivosPasoCuatro_TotalSaldoASaldarRevisas(filas)
+            RecuperaFacturasDeGastosPorAsiento(filas)
             RecuperaManualMetodoRFC()
 
             Dim llenas = sinFactura.Where(Function(x) Convert.ToString(x("UUID_Factura")) <> "").ToList()

@@ -358,7 +358,7 @@ Public Class TransferenciaPagosFormTests
         Pago(Nothing, -50D, "X", "PAGO")
         Consultar()
 
-        Llamar("Busqueda_de_archivosPasoCuatro_TotalSaldoASaldarRevisas", New List(Of DataRow))
+        Llamar("RecuperaFacturasDeGastosPorAsiento", New List(Of DataRow))
 
         Assert.Equal({uno, "Transferencia electrónica de fondos", "PUE", "MANUAL", "1"}, {Fila(a1)("UUID_Factura"), Fila(a1)("forma_de_pago"), Fila(a1)("metodo_pago"), Fila(a1)("recuperacion_final"), CStr(Fila(a1)("cantidad_de_facturas"))})
         Assert.Equal({libre, "Por definir", "2"}, {Fila(a2)("UUID_Factura"), Fila(a2)("forma_de_pago"), CStr(Fila(a2)("cantidad_de_facturas"))})
