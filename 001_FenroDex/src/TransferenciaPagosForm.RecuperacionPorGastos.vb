@@ -117,7 +117,7 @@ Partial Public Class TransferenciaPagosForm
                                 Dim pos = (From c In context.TRANSFERENCIAPAGOS Where c.asiento = CDbl(asiento_base) Order By c.id_trans).ToList
                                 Dim asientorelacionado = gasto.asientorelacionado
                                 Dim foliofiscal = gasto.folio_fiscal.ToUpper
-                                Dim waw = gasto.usuario
+                                Dim usuarioGasto = gasto.usuario
                                 Dim metodo_pago = gasto.metodo_pago
                                 Dim forma_de_pago = gasto.forma_de_pago
                                 Dim rfcx = gasto.rfc
@@ -218,9 +218,9 @@ Partial Public Class TransferenciaPagosForm
                                                 ' The recovering user is the expense's usuario, and
                                                 ' every link made here is marked "MANUAL".
                                                 If Me.InvokeRequired Then
-                                                    Me.Invoke(Sub() l("recuperado_por") = waw)
+                                                    Me.Invoke(Sub() l("recuperado_por") = usuarioGasto)
                                                 Else
-                                                    l("recuperado_por") = waw
+                                                    l("recuperado_por") = usuarioGasto
                                                 End If
                                                 If Me.InvokeRequired Then
                                                     Me.Invoke(Sub() l("recuperacion_final") = "MANUAL")
@@ -290,9 +290,9 @@ Partial Public Class TransferenciaPagosForm
                                                     End If
                                                 End If
                                                 If Me.InvokeRequired Then
-                                                    Me.Invoke(Sub() l("recuperado_por") = waw)
+                                                    Me.Invoke(Sub() l("recuperado_por") = usuarioGasto)
                                                 Else
-                                                    l("recuperado_por") = waw
+                                                    l("recuperado_por") = usuarioGasto
                                                 End If
                                                 If Me.InvokeRequired Then
                                                     Me.Invoke(Sub() l("recuperacion_final") = "MANUAL")
@@ -322,7 +322,7 @@ Partial Public Class TransferenciaPagosForm
                                     Dim pos = (From c In context.TRANSFERENCIAPAGOS Where c.asiento = CDbl(asiento_base)).ToList
                                     Dim asientorelacionado = gastosX.asientorelacionado
                                     Dim foliofiscal = gastosX.folio_fiscal.ToUpper
-                                    Dim waw = gastosX.usuario
+                                    Dim usuarioGasto = gastosX.usuario
                                     Dim metodo_pago = gastosX.metodo_pago
                                     Dim forma_de_pago = gastosX.forma_de_pago
                                     Dim rfcx = gastosX.rfc
@@ -394,9 +394,9 @@ Partial Public Class TransferenciaPagosForm
                                                         End If
                                                     End If
                                                     If Me.InvokeRequired Then
-                                                        Me.Invoke(Sub() l("recuperado_por") = waw)
+                                                        Me.Invoke(Sub() l("recuperado_por") = usuarioGasto)
                                                     Else
-                                                        l("recuperado_por") = waw
+                                                        l("recuperado_por") = usuarioGasto
                                                     End If
                                                     If Me.InvokeRequired Then
                                                         Me.Invoke(Sub() l("recuperacion_final") = "MANUAL")
@@ -469,9 +469,9 @@ Partial Public Class TransferenciaPagosForm
                                                         End If
                                                     End If
                                                     If Me.InvokeRequired Then
-                                                        Me.Invoke(Sub() l("recuperado_por") = waw)
+                                                        Me.Invoke(Sub() l("recuperado_por") = usuarioGasto)
                                                     Else
-                                                        l("recuperado_por") = waw
+                                                        l("recuperado_por") = usuarioGasto
                                                     End If
                                                     If Me.InvokeRequired Then
                                                         Me.Invoke(Sub() l("recuperacion_final") = "MANUAL")
