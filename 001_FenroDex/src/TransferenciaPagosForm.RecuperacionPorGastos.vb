@@ -120,14 +120,14 @@ Partial Public Class TransferenciaPagosForm
                                 Dim usuarioGasto = gasto.usuario
                                 Dim metodo_pago = gasto.metodo_pago
                                 Dim forma_de_pago = gasto.forma_de_pago
-                                Dim rfcx = gasto.rfc
+                                Dim rfcGasto = gasto.rfc
                                 ' Here the exclusion is a plain case-insensitive substring test
                                 ' that needs no digit, so it excludes more than the regex applied
                                 ' to the grid concept. pos is already a list, so ToUpper runs in
                                 ' memory and a stored record with a null concepto throws
                                 ' NullReferenceException.
-                                Dim fruta = pos.Where(Function(x) Not x.concepto.ToUpper.Contains("CANCEL") And Not x.concepto.ToUpper.Contains("RECHAZO") And Not x.concepto.ToUpper.Contains("RECLASIFICA"))
-                                Dim temp = fruta.FirstOrDefault
+                                Dim pasesValidos = pos.Where(Function(x) Not x.concepto.ToUpper.Contains("CANCEL") And Not x.concepto.ToUpper.Contains("RECHAZO") And Not x.concepto.ToUpper.Contains("RECLASIFICA"))
+                                Dim temp = pasesValidos.FirstOrDefault
                                 ' With no such stored record the row is left untouched and the
                                 ' folio stays unclaimed, so a later row can still take the same
                                 ' invoice.
@@ -157,9 +157,9 @@ Partial Public Class TransferenciaPagosForm
                                                 l("UUID_Factura") = foliofiscal
                                             End If
                                             If Me.InvokeRequired Then
-                                                Me.Invoke(Sub() l("rfc") = rfcx)
+                                                Me.Invoke(Sub() l("rfc") = rfcGasto)
                                             Else
-                                                l("rfc") = rfcx
+                                                l("rfc") = rfcGasto
                                             End If
                                             If Me.InvokeRequired Then
                                                 Me.Invoke(Sub() l("cantidad_de_facturas") = elementos_update.Count)
@@ -246,9 +246,9 @@ Partial Public Class TransferenciaPagosForm
                                                 l("cantidad_de_facturas") = elementos_update.Count
                                             End If
                                             If Me.InvokeRequired Then
-                                                Me.Invoke(Sub() l("rfc") = rfcx)
+                                                Me.Invoke(Sub() l("rfc") = rfcGasto)
                                             Else
-                                                l("rfc") = rfcx
+                                                l("rfc") = rfcGasto
                                             End If
                                             Dim value = String.Empty
                                             If Me.InvokeRequired Then
@@ -325,9 +325,9 @@ Partial Public Class TransferenciaPagosForm
                                     Dim usuarioGasto = gastosX.usuario
                                     Dim metodo_pago = gastosX.metodo_pago
                                     Dim forma_de_pago = gastosX.forma_de_pago
-                                    Dim rfcx = gastosX.rfc
-                                    Dim fruta = pos.Where(Function(x) Not x.concepto.ToUpper.Contains("CANCEL") And Not x.concepto.ToUpper.Contains("RECHAZO") And Not x.concepto.ToUpper.Contains("RECLASIFICA"))
-                                    Dim temp = fruta.FirstOrDefault
+                                    Dim rfcGasto = gastosX.rfc
+                                    Dim pasesValidos = pos.Where(Function(x) Not x.concepto.ToUpper.Contains("CANCEL") And Not x.concepto.ToUpper.Contains("RECHAZO") And Not x.concepto.ToUpper.Contains("RECLASIFICA"))
+                                    Dim temp = pasesValidos.FirstOrDefault
                                     If temp IsNot Nothing Then
                                         If Not Me.ListaFoliosFiscalesFacturas.Contains(gastosX.folio_fiscal.ToUpper) Then
                                             If Not temp.unk1 = gastosX.lineacontable Then
@@ -350,9 +350,9 @@ Partial Public Class TransferenciaPagosForm
                                                     l("cantidad_de_facturas") = elementos_update.Count
                                                 End If
                                                 If Me.InvokeRequired Then
-                                                    Me.Invoke(Sub() l("rfc") = rfcx)
+                                                    Me.Invoke(Sub() l("rfc") = rfcGasto)
                                                 Else
-                                                    l("rfc") = rfcx
+                                                    l("rfc") = rfcGasto
                                                 End If
                                                 Dim value = String.Empty
                                                 If Me.InvokeRequired Then
@@ -425,9 +425,9 @@ Partial Public Class TransferenciaPagosForm
                                                     l("cantidad_de_facturas") = elementos_update.Count
                                                 End If
                                                 If Me.InvokeRequired Then
-                                                    Me.Invoke(Sub() l("rfc") = rfcx)
+                                                    Me.Invoke(Sub() l("rfc") = rfcGasto)
                                                 Else
-                                                    l("rfc") = rfcx
+                                                    l("rfc") = rfcGasto
                                                 End If
                                                 Dim value = String.Empty
                                                 If Me.InvokeRequired Then
