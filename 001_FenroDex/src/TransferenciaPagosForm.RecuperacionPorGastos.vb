@@ -90,7 +90,6 @@ Partial Public Class TransferenciaPagosForm
                                  And c.folio_fiscal <> "" _
                                  And c.etatus <> "CANCELADA" _
                                  And c.folio_fiscal <> Nothing Order By c.id_gast)
-                    Dim elementos = consulta_gastos.Count
                     ' Unlike consulta_gastos, this query drops the user, folio and status filters,
                     ' so cantidad_de_facturas counts every expense on the entry. Example: an entry
                     ' with two valid invoices and one cancelled one gives consulta_gastos a count
@@ -109,7 +108,6 @@ Partial Public Class TransferenciaPagosForm
                             ' ListaFoliosFiscalesFacturas must only ever receive upper-case
                             ' values.
                             If Not context.TRANSFERENCIAPAGOS.Any(Function(x) x.FOLIOFISCAL.ToUpper = gasto.folio_fiscal.ToUpper) And Not Me.ListaFoliosFiscalesFacturas.Contains(gasto.folio_fiscal.ToUpper) Then
-                                Dim asiento_numero_temp = Integer.Parse(CStr(gasto.asiento.GetValueOrDefault))
                                 ' pos depends only on the row's asiento, not on the invoice. The
                                 ' first stored transfer record that is not a cancellation,
                                 ' rejection or reclassification supplies the unk1 value copied
@@ -118,8 +116,6 @@ Partial Public Class TransferenciaPagosForm
                                 Dim asientorelacionado = gasto.asientorelacionado
                                 Dim foliofiscal = gasto.folio_fiscal.ToUpper
                                 Dim usuarioGasto = gasto.usuario
-                                Dim metodo_pago = gasto.metodo_pago
-                                Dim forma_de_pago = gasto.forma_de_pago
                                 Dim rfcGasto = gasto.rfc
                                 ' Here the exclusion is a plain case-insensitive substring test
                                 ' that needs no digit, so it excludes more than the regex applied
@@ -315,7 +311,6 @@ Partial Public Class TransferenciaPagosForm
                             Dim gastosX As gastos = listadeGastos.FirstOrDefault
                             If gastosX IsNot Nothing Then
                                 If Not context.TRANSFERENCIAPAGOS.Any(Function(x) x.FOLIOFISCAL.ToUpper = gastosX.folio_fiscal.ToUpper) And Not Me.ListaFoliosFiscalesFacturas.Contains(gastosX.folio_fiscal.ToUpper) Then
-                                    Dim asiento_numero_temp = Integer.Parse(CStr(gastosX.asiento.GetValueOrDefault))
                                     ' This query has no Order By, so which stored record counts as
                                     ' first depends on the order the database returns. The
                                     ' single-match branch orders by id_trans.
@@ -323,8 +318,6 @@ Partial Public Class TransferenciaPagosForm
                                     Dim asientorelacionado = gastosX.asientorelacionado
                                     Dim foliofiscal = gastosX.folio_fiscal.ToUpper
                                     Dim usuarioGasto = gastosX.usuario
-                                    Dim metodo_pago = gastosX.metodo_pago
-                                    Dim forma_de_pago = gastosX.forma_de_pago
                                     Dim rfcGasto = gastosX.rfc
                                     Dim pasesValidos = pos.Where(Function(x) Not x.concepto.ToUpper.Contains("CANCEL") And Not x.concepto.ToUpper.Contains("RECHAZO") And Not x.concepto.ToUpper.Contains("RECLASIFICA"))
                                     Dim temp = pasesValidos.FirstOrDefault
