@@ -352,9 +352,9 @@ Partial Public Class TransferenciaPagosForm
                     ElseIf CAT3.Trim.StartsWith("OC") Then
 
                         ''-----Aqui hay que buscar el importe en las posiciones de retencion, y mas arriba en donde se encuentran las percepciones
-                        Dim match3 = Regex.Match(Concepto, Patron)
-                        Dim RFC As String = match3.Value.Replace(" ", "").Replace("-", "") 'RFC completo
-                        If match3.Success Then
+                        Dim ConceptoRFCOCMatch = Regex.Match(Concepto, Patron)
+                        Dim RFC As String = ConceptoRFCOCMatch.Value.Replace(" ", "").Replace("-", "") 'RFC completo
+                        If ConceptoRFCOCMatch.Success Then
                             ' Same inclusive window logic as GE, using the OC day tolerance.
                             Dim fechaMaxOC As DateTime = DiaFechaEnc.AddDays(ToleranciaOCDiasBusqueda)
                             Dim fechaMinOC As DateTime = DiaFechaEnc.AddDays(-ToleranciaOCDiasBusqueda)
