@@ -8,7 +8,7 @@ Partial Public Class TransferenciaPagosForm
     Dim _facturas As List(Of enc_facturas)
     Dim _facturaRelacion As String
     Dim BaseDeDatos As New DataSet
-    Dim DELTEFFT As New List(Of JContainer(Of String, String, String))
+    Dim ListaAsientosIzq As New List(Of JContainer(Of String, String, String))
     Dim UsuarioLoggeado As PERFILES_USUARIOS
     Dim UsuarioGrupo As PERFILES_GRUPOS
 

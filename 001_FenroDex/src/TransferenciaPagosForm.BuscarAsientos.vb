@@ -51,7 +51,7 @@ Partial Public Class TransferenciaPagosForm
                                    Dim concepto = Convert.ToString(LetraCT("concepto"))
                                    Dim ImporteC = Convert.ToString(LetraCT("importe"))
 
-                                   ' Reset per row, so only DELTEFFT keeps values across rows.
+                                   ' Reset per row, so only ListaAsientosIzq keeps values across rows.
                                    foliofacrecuperado = New JContainer(Of String, String, String, String)
                                    asientos = New List(Of JContainer(Of String, String, String))
                                    asientos1216 = New List(Of JContainer(Of String, String, String))
@@ -74,7 +74,7 @@ Partial Public Class TransferenciaPagosForm
                                    asientosizq.Add( _
                             New JContainer(Of String, String, String)(LetraCT("siguienteAsientosI").ToString(), LetraCT("Dias").ToString(), LetraCT("DiasReembolso").ToString()))
 
-                                   DELTEFFT.AddRange(asientosizq)
+                                   ListaAsientosIzq.AddRange(asientosizq)
                                    'Existe validacion entre una referencia 1000
 
                                    If Not (Referenciao1000 Is Nothing) Then
