@@ -16,18 +16,18 @@ Partial Public Class TransferenciaPagosForm
     Inherits Form
 
     ''' <summary>
-    ''' Builds the CANCELADOS and GRAFICA sheets in cxml_workbook. dtSource.DataSource must be a
+    ''' Builds the CANCELADOS and GRAFICA sheets in cxml_workbook. vista.DataSource must be a
     ''' DataView, or the DirectCast throws. Neither sheet name may already exist in the workbook, so
     ''' this runs once per workbook.
     ''' </summary>
-    Private Sub AddSheetToWorkbook(ByVal dtSource As GridView, ByVal PagosCancelados As DataTable)
+    Private Sub AddSheetToWorkbook(ByVal vista As GridView, ByVal PagosCancelados As DataTable)
 
         ' ClosedXML writes PagosCancelados with its column names as the header row.
         Dim ws_pagos_cancelados = cxml_workbook.Worksheets.Add(PagosCancelados, "CANCELADOS")
         Dim ws_grafica = cxml_workbook.Worksheets.Add("GRAFICA")
         ' ToTable copies only the rows the DataView exposes, so its RowFilter and sort apply. The
         ' counts below never touch the grid's source.
-        Dim dt = DirectCast(dtSource.DataSource, DataView).ToTable
+        Dim dt = DirectCast(vista.DataSource, DataView).ToTable
         ' Every count uses exact, lower-cased matches with no trimming. A DBNull field becomes an
         ' empty string and matches no named value. "Pendiente" means any status_xml other than
         ' "encontrado2", including empty. Each count rescans all rows.
