@@ -39,8 +39,6 @@ Partial Public Class TransferenciaPagosForm
                     Dim fila As DataRow = vista.GetDataRow(h)
                     ' DBNull converts to an empty string; a row lacking a posting matches only itself.
                     Dim asiento = Convert.ToString(fila("asiento"))
-                    Dim concepto = Convert.ToString(fila("concepto"))
-                    Dim importe = Convert.ToString(fila("importe"))
                     Dim pases = CType(DgvDatos.DataSource, DataTable).AsEnumerable().Where(Function(x As DataRow) x Is fila OrElse (asiento <> "" AndAlso Convert.ToString(x("asiento")) = asiento))
                     For Each pase As DataRow In pases
                         ' Repeated postings rewrite identical values, so row order has no effect.

@@ -144,14 +144,11 @@ Partial Public Class TransferenciaPagosForm
         ' One buffer is reused for every row, because Rows.Add copies the values into a new
         ' DataRow.
         Dim values(dt.Columns.Count - 1) As Object
-        Dim datarowSeparacion = New List(Of System.Data.DataRow)()
-        Dim datarowServicio = New List(Of System.Data.DataRow)()
 
         For index = 0 To GridView1.RowCount - 1
             ' This assumes the grid is bound to a DataTable. A row that is not a DataRowView fails
             ' the cast.
             Dim datarow = CType(GridView1.GetRow(index), DataRowView)
-            datarowSeparacion.Add(datarow.Row)
 
             For i = 0 To dt.Columns.Count - 1
                 'Guardando los valores de las celdas en el arreglos

@@ -124,7 +124,6 @@ Partial Public Class TransferenciaPagosForm
                     Dim DiaFechaEnc As DateTime = Nothing
                     Dim ImporteDecEnc As Decimal
                     Dim ImporteDecEncNeg As Decimal
-                    Dim provider As IFormatProvider = CultureInfo.InvariantCulture
                     ImporteDecEnc = 0
                     ImporteDecEncNeg = 0
 
