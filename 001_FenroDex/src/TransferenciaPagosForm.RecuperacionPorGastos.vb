@@ -8,7 +8,7 @@ Partial Public Class TransferenciaPagosForm
     ''' the first unclaimed valid invoice, stores the transfer line on that expense, and fills the
     ''' row's invoice UUID, RFC, invoice count, payment method, payment form and recovering user.
     ''' </summary>
-    Private Sub RecuperaFacturasDeGastosPorAsiento(destinatario As List(Of DataRow))
+    Private Sub RecuperaFacturasDeGastosPorAsiento(filas As List(Of DataRow))
         Dim registros_por_analizar_temporal As New List(Of DataRow)
         Dim registros_por_analizar As New List(Of DataRow)
         ' With no rows, total_filas is -1 and the loop does not run. Rows are collected in handle
