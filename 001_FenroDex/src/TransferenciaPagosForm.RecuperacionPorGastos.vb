@@ -171,7 +171,7 @@ Partial Public Class TransferenciaPagosForm
                                             If Not value Is String.Empty Then
                                                 Dim val = Nothing
                                                 Dim formaPagoTemp = Nothing
-                                                Dim ax = 0
+                                                Dim clave = 0
                                                 ' Both the long and the short forms, in any case,
                                                 ' map to "PUE" or "PPD". Any other value, or none,
                                                 ' sets the cell to Nothing and overwrites what it
@@ -195,8 +195,8 @@ Partial Public Class TransferenciaPagosForm
                                                 ' value is copied as is. "00" trims to "", which
                                                 ' fails to parse, so "00" itself is copied.
                                                 If Not String.IsNullOrEmpty(gasto.forma_de_pago) Then
-                                                    If Integer.TryParse(gasto.forma_de_pago.Trim.TrimStart("0"), ax) Then
-                                                        If Constants.FormasDePago.TryGetValue(ax, formaPagoTemp) Then
+                                                    If Integer.TryParse(gasto.forma_de_pago.Trim.TrimStart("0"), clave) Then
+                                                        If Constants.FormasDePago.TryGetValue(clave, formaPagoTemp) Then
                                                             If Me.InvokeRequired Then
                                                                 Me.Invoke(Sub() l("forma_de_pago") = formaPagoTemp)
                                                             Else
@@ -255,7 +255,7 @@ Partial Public Class TransferenciaPagosForm
                                             If Not value Is String.Empty Then
                                                 Dim val = Nothing
                                                 Dim formaPagoTemp = Nothing
-                                                Dim ax = 0
+                                                Dim clave = 0
                                                 If Not String.IsNullOrEmpty(gasto.metodo_pago) Then
                                                     If gasto.metodo_pago.ToLower = "pagoenunasolaexhibicion" Or gasto.metodo_pago.ToLower = "pue" Then
                                                         val = "PUE"
@@ -269,8 +269,8 @@ Partial Public Class TransferenciaPagosForm
                                                     l("metodo_pago") = val
                                                 End If
                                                 If Not String.IsNullOrEmpty(gasto.forma_de_pago) Then
-                                                    If Integer.TryParse(gasto.forma_de_pago.Trim.TrimStart("0"), ax) Then
-                                                        If Constants.FormasDePago.TryGetValue(ax, formaPagoTemp) Then
+                                                    If Integer.TryParse(gasto.forma_de_pago.Trim.TrimStart("0"), clave) Then
+                                                        If Constants.FormasDePago.TryGetValue(clave, formaPagoTemp) Then
                                                             If Me.InvokeRequired Then
                                                                 Me.Invoke(Sub() l("forma_de_pago") = formaPagoTemp)
                                                             Else
@@ -356,7 +356,7 @@ Partial Public Class TransferenciaPagosForm
                                                 If Not value Is String.Empty Then
                                                     Dim val = Nothing
                                                     Dim formaPagoTemp = Nothing
-                                                    Dim ax = 0
+                                                    Dim clave = 0
                                                     If Not String.IsNullOrEmpty(gastosX.metodo_pago) Then
                                                         If gastosX.metodo_pago.ToLower = "pagoenunasolaexhibicion" Or gastosX.metodo_pago.ToLower = "pue" Then
                                                             val = "PUE"
@@ -370,8 +370,8 @@ Partial Public Class TransferenciaPagosForm
                                                         l("metodo_pago") = val
                                                     End If
                                                     If Not String.IsNullOrEmpty(gastosX.forma_de_pago) Then
-                                                        If Integer.TryParse(gastosX.forma_de_pago.Trim.TrimStart("0"), ax) Then
-                                                            If Constants.FormasDePago.TryGetValue(ax, formaPagoTemp) Then
+                                                        If Integer.TryParse(gastosX.forma_de_pago.Trim.TrimStart("0"), clave) Then
+                                                            If Constants.FormasDePago.TryGetValue(clave, formaPagoTemp) Then
                                                                 If Me.InvokeRequired Then
                                                                     Me.Invoke(Sub() l("forma_de_pago") = formaPagoTemp)
                                                                 Else
@@ -431,7 +431,7 @@ Partial Public Class TransferenciaPagosForm
                                                 If Not value Is String.Empty Then
                                                     Dim val = Nothing
                                                     Dim formaPagoTemp = Nothing
-                                                    Dim ax = 0
+                                                    Dim clave = 0
                                                     If Not String.IsNullOrEmpty(gastosX.metodo_pago) Then
                                                         If gastosX.metodo_pago.ToLower = "pagoenunasolaexhibicion" Or gastosX.metodo_pago.ToLower = "pue" Then
                                                             val = "PUE"
@@ -445,8 +445,8 @@ Partial Public Class TransferenciaPagosForm
                                                         l("metodo_pago") = val
                                                     End If
                                                     If Not String.IsNullOrEmpty(gastosX.forma_de_pago) Then
-                                                        If Integer.TryParse(gastosX.forma_de_pago.Trim.TrimStart("0"), ax) Then
-                                                            If Constants.FormasDePago.TryGetValue(ax, formaPagoTemp) Then
+                                                        If Integer.TryParse(gastosX.forma_de_pago.Trim.TrimStart("0"), clave) Then
+                                                            If Constants.FormasDePago.TryGetValue(clave, formaPagoTemp) Then
                                                                 If Me.InvokeRequired Then
                                                                     Me.Invoke(Sub() l("forma_de_pago") = formaPagoTemp)
                                                                 Else
