@@ -406,7 +406,7 @@ Partial Public Class BusquedaFacturasTDC
                                                     textoItem = itemTDC("TEXTO").ToString()
                                                 End If
 
-                                                Dim rfcIdentificado As String = TextoUtils.ContieneRFC(textoItem)
+                                                Dim rfcIdentificado As String = TextoUtils.ExtraerRFC(textoItem)
 
                                                 If Not String.IsNullOrEmpty(rfcIdentificado) Then
                                                     If columnaCategoria IsNot Nothing Then

@@ -3,7 +3,7 @@ Imports System.Text.RegularExpressions
 
 Module TextoUtils
 
-    Public Function ContieneRFC(texto As String)
+    Public Function ExtraerRFC(texto As String)
         ' Month must be 01-12 and day 01-31; single spaces or hyphens may separate the parts.
         Dim patron As String = "([A-ZÑ&]{3,4}) ?(?:- ?)?(\d{2}(?:0[1-9]|1[0-2])(?:0[1-9]|[12]\d|3[01])) ?(?:- ?)?([A-Z\d]{2})([A\d])"
 

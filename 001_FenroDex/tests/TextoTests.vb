@@ -3,12 +3,12 @@ Imports System.Globalization
 Public Class TextoTests
 
     <Fact>
-    Sub ContieneRFCDevuelveElRFCHallado()
-        Assert.Equal("EKU9003173C9", TextoUtils.ContieneRFC("Pago factura EKU9003173C9 marzo"))
-        Assert.Equal("ABC-800101-XY1", TextoUtils.ContieneRFC("Proveedor ABC-800101-XY1."))
+    Sub ExtraerRFCDevuelveElRFCHallado()
+        Assert.Equal("EKU9003173C9", TextoUtils.ExtraerRFC("Pago factura EKU9003173C9 marzo"))
+        Assert.Equal("ABC-800101-XY1", TextoUtils.ExtraerRFC("Proveedor ABC-800101-XY1."))
         ' Month 13 and lowercase letters are no RFC.
-        Assert.Equal("", TextoUtils.ContieneRFC("ABC801301XY1"))
-        Assert.Equal("", TextoUtils.ContieneRFC("eku9003173c9"))
+        Assert.Equal("", TextoUtils.ExtraerRFC("ABC801301XY1"))
+        Assert.Equal("", TextoUtils.ExtraerRFC("eku9003173c9"))
     End Sub
 
     <Fact>
