@@ -1,4 +1,4 @@
--- Sample rows for the SQL Server stand-in, applied after the schema of 001_FenroDex/sql.
+-- Sample rows for the SQL Server stand-in, applied after the schema of FenroDex/sql.
 -- Sign in as admin with the password fenrodex: the salt and hash are what
 -- CryptoUtils.ComputeHash gives for it (PBKDF2-SHA1, 10101 iterations, 24 bytes each).
 INSERT INTO PERFILES_GRUPOS (Nombre) VALUES ('Administradores');

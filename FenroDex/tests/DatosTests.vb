@@ -3,7 +3,7 @@ Imports System.Data.Entity.Core
 Imports System.Data.Entity.Infrastructure
 
 ''' <summary>
-''' Runs against the SQL Server stand-in (stubs/SqlServer) holding the schema of 001_FenroDex/sql.
+''' Runs against the SQL Server stand-in (stubs/SqlServer) holding the schema of FenroDex/sql.
 ''' Every test writes rows with keys of its own, so tests do not see each other's data.
 ''' </summary>
 Public Class DatosTests
