@@ -20,9 +20,11 @@ Module Muestra
     ''' <summary>
     ''' Under Mono, outside the default AppDomain (as in the test host), System.Web's HttpUtility
     ''' (CFDIReader.ObtenerXMLValido) puts in a web configuration system that has no connection
-    ''' strings. The tests that reach it put back the program's own (client) configuration.
+    ''' strings, once, and not always on the thread that used it. It is made to do so here, before
+    ''' the program's own (client) configuration is put back.
     ''' </summary>
     Sub ConfiguracionDelPrograma()
+        Web.HttpUtility.HtmlDecode("&lt;")
         Dim campo = GetType(Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.Static Or BindingFlags.NonPublic)
         If campo Is Nothing OrElse campo.GetValue(Nothing).GetType().Name = "ClientConfigurationSystem" Then Return
         campo.SetValue(Nothing, Activator.CreateInstance(campo.FieldType.Assembly.GetType("System.Configuration.ClientConfigurationSystem"), True))
