@@ -108,35 +108,35 @@ Partial Public Class TransferenciaPagosForm
                             ' ListaFoliosFiscalesFacturas must only ever receive upper-case
                             ' values.
                             If Not context.TRANSFERENCIAPAGOS.Any(Function(x) x.FOLIOFISCAL.ToUpper = gasto.folio_fiscal.ToUpper) And Not Me.ListaFoliosFiscalesFacturas.Contains(gasto.folio_fiscal.ToUpper) Then
-                                ' pos depends only on the row's asiento, not on the invoice. The
+                                ' pasesDelAsiento depends only on the row's asiento, not on the invoice. The
                                 ' first stored transfer record that is not a cancellation,
                                 ' rejection or reclassification supplies the unk1 value copied
                                 ' into the invoice's lineacontable.
-                                Dim pos = (From c In context.TRANSFERENCIAPAGOS Where c.asiento = CDbl(asiento_base) Order By c.id_trans).ToList
+                                Dim pasesDelAsiento = (From c In context.TRANSFERENCIAPAGOS Where c.asiento = CDbl(asiento_base) Order By c.id_trans).ToList
                                 Dim asientorelacionado = gasto.asientorelacionado
                                 Dim foliofiscal = gasto.folio_fiscal.ToUpper
                                 Dim usuarioGasto = gasto.usuario
                                 Dim rfcGasto = gasto.rfc
                                 ' Here the exclusion is a plain case-insensitive substring test
                                 ' that needs no digit, so it excludes more than the regex applied
-                                ' to the grid concept. pos is already a list, so ToUpper runs in
+                                ' to the grid concept. pasesDelAsiento is already a list, so ToUpper runs in
                                 ' memory and a stored record with a null concepto throws
                                 ' NullReferenceException.
-                                Dim pasesValidos = pos.Where(Function(x) Not x.concepto.ToUpper.Contains("CANCEL") And Not x.concepto.ToUpper.Contains("RECHAZO") And Not x.concepto.ToUpper.Contains("RECLASIFICA"))
-                                Dim temp = pasesValidos.FirstOrDefault
+                                Dim pasesValidos = pasesDelAsiento.Where(Function(x) Not x.concepto.ToUpper.Contains("CANCEL") And Not x.concepto.ToUpper.Contains("RECHAZO") And Not x.concepto.ToUpper.Contains("RECLASIFICA"))
+                                Dim primerPaseValido = pasesValidos.FirstOrDefault
                                 ' With no such stored record the row is left untouched and the
                                 ' folio stays unclaimed, so a later row can still take the same
                                 ' invoice.
-                                If temp IsNot Nothing Then
+                                If primerPaseValido IsNot Nothing Then
                                     If Not Me.ListaFoliosFiscalesFacturas.Contains(gasto.folio_fiscal.ToUpper) Then
                                         ' The expense is written back only when its lineacontable
                                         ' differs. SaveChanges runs per match, before the row
                                         ' cells are filled, so each link is committed on its own.
                                         ' The folio is claimed in the list before saving. The
                                         ' equal case below fills the row without saving.
-                                        If Not temp.unk1 = gasto.lineacontable Then
+                                        If Not primerPaseValido.unk1 = gasto.lineacontable Then
                                             Me.ListaFoliosFiscalesFacturas.Add(gasto.folio_fiscal.ToUpper)
-                                            gasto.lineacontable = temp.unk1
+                                            gasto.lineacontable = primerPaseValido.unk1
                                             gRep.SaveChanges()
                                             If Me.InvokeRequired Then
                                                 ' For a String, "= Nothing" is also true for "", so
@@ -224,7 +224,7 @@ Partial Public Class TransferenciaPagosForm
                                                     l("recuperacion_final") = "MANUAL"
                                                 End If
                                             End If
-                                        ElseIf temp.unk1 = gasto.lineacontable Then
+                                        ElseIf primerPaseValido.unk1 = gasto.lineacontable Then
                                             Me.ListaFoliosFiscalesFacturas.Add(gasto.folio_fiscal.ToUpper)
                                             If Me.InvokeRequired Then
                                                 Me.Invoke(Sub() l("asientorelacionado") = If(asientorelacionado = Nothing, Nothing, asientorelacionado.Trim))
@@ -314,18 +314,18 @@ Partial Public Class TransferenciaPagosForm
                                     ' This query has no Order By, so which stored record counts as
                                     ' first depends on the order the database returns. The
                                     ' single-match branch orders by id_trans.
-                                    Dim pos = (From c In context.TRANSFERENCIAPAGOS Where c.asiento = CDbl(asiento_base)).ToList
+                                    Dim pasesDelAsiento = (From c In context.TRANSFERENCIAPAGOS Where c.asiento = CDbl(asiento_base)).ToList
                                     Dim asientorelacionado = gastosX.asientorelacionado
                                     Dim foliofiscal = gastosX.folio_fiscal.ToUpper
                                     Dim usuarioGasto = gastosX.usuario
                                     Dim rfcGasto = gastosX.rfc
-                                    Dim pasesValidos = pos.Where(Function(x) Not x.concepto.ToUpper.Contains("CANCEL") And Not x.concepto.ToUpper.Contains("RECHAZO") And Not x.concepto.ToUpper.Contains("RECLASIFICA"))
-                                    Dim temp = pasesValidos.FirstOrDefault
-                                    If temp IsNot Nothing Then
+                                    Dim pasesValidos = pasesDelAsiento.Where(Function(x) Not x.concepto.ToUpper.Contains("CANCEL") And Not x.concepto.ToUpper.Contains("RECHAZO") And Not x.concepto.ToUpper.Contains("RECLASIFICA"))
+                                    Dim primerPaseValido = pasesValidos.FirstOrDefault
+                                    If primerPaseValido IsNot Nothing Then
                                         If Not Me.ListaFoliosFiscalesFacturas.Contains(gastosX.folio_fiscal.ToUpper) Then
-                                            If Not temp.unk1 = gastosX.lineacontable Then
+                                            If Not primerPaseValido.unk1 = gastosX.lineacontable Then
                                                 Me.ListaFoliosFiscalesFacturas.Add(gastosX.folio_fiscal.ToUpper)
-                                                gastosX.lineacontable = temp.unk1
+                                                gastosX.lineacontable = primerPaseValido.unk1
                                                 gRep.SaveChanges()
                                                 If Me.InvokeRequired Then
                                                     Me.Invoke(Sub() l("asientorelacionado") = asientorelacionado)
@@ -400,7 +400,7 @@ Partial Public Class TransferenciaPagosForm
                                                 ' Linking an invoice ends the search, so one payment
                                                 ' row takes at most one invoice.
                                                 analizado_array = True
-                                            ElseIf temp.unk1 = gastosX.lineacontable Then
+                                            ElseIf primerPaseValido.unk1 = gastosX.lineacontable Then
                                                 Me.ListaFoliosFiscalesFacturas.Add(gastosX.folio_fiscal.ToUpper)
                                                 If Me.InvokeRequired Then
                                                     Me.Invoke(Sub() l("asientorelacionado") = asientorelacionado)
@@ -477,7 +477,7 @@ Partial Public Class TransferenciaPagosForm
                                         End If
                                     Else
                                         ' Leaving the loop instead of trying the next candidate
-                                        ' loses nothing: pos depends only on asiento_base, so
+                                        ' loses nothing: pasesDelAsiento depends only on asiento_base, so
                                         ' every remaining invoice would find no stored record
                                         ' either.
                                         Exit While
