@@ -148,7 +148,7 @@ Partial Public Class TransferenciaPagosForm
     ''' NO PROCESADO, and keeps the range of their dates in DTFechaInicial and DTFechaFinal.
     ''' </summary>
     Private Sub AgregarPagosDelArchivo(RutaArchivo As String)
-        Dim hoja As DataTable = Utils.AggresoToDataTable(RutaArchivo)
+        Dim hoja As DataTable = Utils.AgressoToDataTable(RutaArchivo)
         Dim reporte As DataTable = New ReporteDePagosDiarios().CrearReporte()
         For Each r As DataRow In hoja.Rows
             reporte.Rows.Add(r.ItemArray.Take(reporte.Columns.Count).ToArray())

@@ -6,7 +6,7 @@ Module Utils
     ''' A (case-sensitive) gives the column names, and data starts one row below that. With no such
     ''' cell, row 1 is the header.
     ''' </summary>
-    Public Function AggresoToDataTable(ByVal excelDocumentPath As String) As DataTable
+    Public Function AgressoToDataTable(ByVal excelDocumentPath As String) As DataTable
         Dim dtResult As New DataTable()
         Dim errores As String = ""
         Dim rowStart As Integer = 1

@@ -13,7 +13,7 @@ Public Class ExcelTests
     End Function
 
     <Fact>
-    Sub AggresoToDataTableTomaLaFilaTrasNProvComoEncabezado()
+    Sub AgressoToDataTableTomaLaFilaTrasNProvComoEncabezado()
         Dim ruta = Libro(Sub(h)
                              h.Cells("A1").Value = "nº prov"
                              h.Cells("A2").Value = "Proveedor"
@@ -31,7 +31,7 @@ Public Class ExcelTests
                              h.Cells("B4").Value = "no es numero"
                          End Sub)
         Try
-            Dim tabla = Utils.AggresoToDataTable(ruta)
+            Dim tabla = Utils.AgressoToDataTable(ruta)
 
             Assert.Equal(6, tabla.Columns.Count)
             Assert.Equal("Proveedor", tabla.Columns(0).ColumnName)
