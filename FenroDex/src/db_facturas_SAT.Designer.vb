@@ -31,7 +31,7 @@ Partial Class db_facturas_SAT
         Me.Label3 = New System.Windows.Forms.Label()
         Me.ProgressPanelDescargarArchivos = New DevExpress.XtraWaitForm.ProgressPanel()
         Me.DataGridView1 = New System.Windows.Forms.DataGridView()
-        Me.CmsAsocialAsientoRelacionado = New System.Windows.Forms.ContextMenuStrip(Me.components)
+        Me.CmsAsociarAsientoRelacionado = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripMenuItem2 = New System.Windows.Forms.ToolStripMenuItem()
         Me.AsociarAsientoRelacionadoToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -39,7 +39,7 @@ Partial Class db_facturas_SAT
         Me.GroupBox1.SuspendLayout()
         Me.GroupBox2.SuspendLayout()
         CType(Me.DataGridView1, System.ComponentModel.ISupportInitialize).BeginInit()
-        Me.CmsAsocialAsientoRelacionado.SuspendLayout()
+        Me.CmsAsociarAsientoRelacionado.SuspendLayout()
         Me.SuspendLayout()
         '
         'GroupBox1
@@ -285,11 +285,11 @@ Partial Class db_facturas_SAT
         Me.DataGridView1.Size = New System.Drawing.Size(1306, 457)
         Me.DataGridView1.TabIndex = 3
         '
-        'CmsAsocialAsientoRelacionado
+        'CmsAsociarAsientoRelacionado
         '
-        Me.CmsAsocialAsientoRelacionado.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem1, Me.ToolStripMenuItem2, Me.AsociarAsientoRelacionadoToolStripMenuItem})
-        Me.CmsAsocialAsientoRelacionado.Name = "CmsAsocialAsientoRelacionado"
-        Me.CmsAsocialAsientoRelacionado.Size = New System.Drawing.Size(230, 70)
+        Me.CmsAsociarAsientoRelacionado.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem1, Me.ToolStripMenuItem2, Me.AsociarAsientoRelacionadoToolStripMenuItem})
+        Me.CmsAsociarAsientoRelacionado.Name = "CmsAsociarAsientoRelacionado"
+        Me.CmsAsociarAsientoRelacionado.Size = New System.Drawing.Size(230, 70)
         '
         'ToolStripMenuItem1
         '
@@ -326,7 +326,7 @@ Partial Class db_facturas_SAT
         Me.GroupBox2.ResumeLayout(False)
         Me.GroupBox2.PerformLayout()
         CType(Me.DataGridView1, System.ComponentModel.ISupportInitialize).EndInit()
-        Me.CmsAsocialAsientoRelacionado.ResumeLayout(False)
+        Me.CmsAsociarAsientoRelacionado.ResumeLayout(False)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

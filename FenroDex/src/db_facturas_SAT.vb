@@ -23,7 +23,7 @@ Partial Public Class db_facturas_SAT
     Friend WithEvents ch_lista_rfc As System.Windows.Forms.CheckBox
     Friend WithEvents chFolioFiscal As System.Windows.Forms.CheckBox
     Friend WithEvents chBusqFactFondoFijo As System.Windows.Forms.CheckBox
-    Friend WithEvents CmsAsocialAsientoRelacionado As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents CmsAsociarAsientoRelacionado As System.Windows.Forms.ContextMenuStrip
 
     Private Sub DataGridView1_RowPostPaint(sender As Object, e As DataGridViewRowPostPaintEventArgs) Handles DataGridView1.RowPostPaint
         DrawRowNumbers(sender, e)
@@ -135,7 +135,7 @@ Partial Public Class db_facturas_SAT
     Private Sub DataGridView1_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridView1.CellMouseClick
         If e.Button = Windows.Forms.MouseButtons.Right Then
             ' Uses the screen position of the cursor, not the cell coordinates in e.
-            CmsAsocialAsientoRelacionado.Show(MousePosition.X, MousePosition.Y)
+            CmsAsociarAsientoRelacionado.Show(MousePosition.X, MousePosition.Y)
         End If
     End Sub
 
