@@ -8,10 +8,6 @@ Imports System.Data.Entity.Infrastructure
 ''' </summary>
 Public Class DatosTests
 
-    Public Sub New()
-        ConfiguracionDelPrograma()
-    End Sub
-
     Private Shared Function Unico() As String
         Return Guid.NewGuid().ToString("N").Substring(0, 10).ToUpper()
     End Function

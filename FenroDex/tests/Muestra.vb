@@ -20,8 +20,8 @@ Module Muestra
     ''' <summary>
     ''' Under Mono, outside the default AppDomain (as in the test host), System.Web's HttpUtility
     ''' (CFDIReader.ObtenerXMLValido) puts in a web configuration system that has no connection
-    ''' strings, once, and not always on the thread that used it. It is made to do so here, before
-    ''' the program's own (client) configuration is put back.
+    ''' strings, once, and it can come in after a test has put the configuration back. It is made
+    ''' to come in here, before the program's own (client) configuration is put back.
     ''' </summary>
     Sub ConfiguracionDelPrograma()
         Web.HttpUtility.HtmlDecode("&lt;")

@@ -20,7 +20,6 @@ Public Class TransferenciaPagosFormTests
 
     Sub New()
         FormulariosEnEsteHilo()
-        ConfiguracionDelPrograma()
         ' An error shown in a message box would wait for a click: it is noted and closed instead.
         AddHandler vigia.Tick, Sub()
                                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name.Contains("MessageBox")).ToList()
