@@ -57,6 +57,8 @@ Partial Public Class db_facturas_SAT
             End If
 
             MiDataset.Tables.Clear()
+            ' Hidden until it is bound again: Mono's grid keeps its first shown column when its columns are dropped, and would paint from one that is gone.
+            DataGridView1.Visible = False
             DataGridView1.DataSource = Nothing
 
             Dim fecha1 As Date = CType(date1.Text, Date)
@@ -337,6 +339,7 @@ Partial Public Class db_facturas_SAT
                 Me.DataGridView1.RowHeadersWidthSizeMode = DataGridViewRowHeadersWidthSizeMode.EnableResizing
                 DataGridView1.RowHeadersVisible = False
                 DataGridView1.DataSource = DTResult
+                DataGridView1.Visible = True
                 DataGridView1.RowHeadersVisible = True
 
                 If DataGridView1.Columns.Cast(Of DataGridViewTextBoxColumn)().Any(Function(x) x.Name = "tipo_cambio") Then

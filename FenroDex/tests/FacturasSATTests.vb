@@ -147,8 +147,16 @@ Public Class FacturasSATTests
     <InlineData("ch_lista_rfc", "", "")>
     Sub BuscarFiltraSegunElModo(modo As String, texto As String, esperadas As String)
         Dim folios = Facturas()
+        Dim busqueda = texto.Replace("{u}", u).Replace("{2}", folios(2))
         Abrir(5)
-        Buscar(modo, texto.Replace("{u}", u).Replace("{2}", folios(2)), #5/10/2023#, #1/1/2024#)
+        Buscar(modo, busqueda, #5/10/2023#, #1/1/2024#)
+        ' The same search again with the grid scrolled to its right end, as its scroll bar leaves it.
+        Dim barra = C(Of DataGridView)("DataGridView1").Controls.OfType(Of HScrollBar)().Single()
+        barra.Value = barra.Maximum - barra.LargeChange
+        GetType(ScrollBar).GetMethod("OnScroll", Bf).Invoke(barra, {New ScrollEventArgs(ScrollEventType.ThumbPosition, barra.Value)})
+        Application.DoEvents()
+        Buscar(modo, busqueda, #5/10/2023#, #1/1/2024#)
+        Assert.True(C(Of DataGridView)("DataGridView1").Visible)
         Dim nuestras = Columna("folio_fiscal").Where(Function(f) folios.Contains(f)).ToList()
         If modo = "ch_lista_rfc" Then
             ' One row per razón social: one of A or B, and C.
